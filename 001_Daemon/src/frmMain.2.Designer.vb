@@ -1,0 +1,46 @@
+Partial Class frmMain
+	Inherits System.Windows.Forms.Form
+	Public WithEvents chkParamSEARCH As System.Windows.Forms.CheckBox
+	Public WithEvents cboParamFORMAT As System.Windows.Forms.ComboBox
+	Public WithEvents txtParamITOL As System.Windows.Forms.TextBox
+	Public WithEvents cboParamITOLU As System.Windows.Forms.ComboBox
+	Public WithEvents Label_26 As System.Windows.Forms.Label
+	Public WithEvents Label_22 As System.Windows.Forms.Label
+	Public WithEvents Label_19 As System.Windows.Forms.Label
+	Public WithEvents Label_18 As System.Windows.Forms.Label
+	Public WithEvents Frame_2 As System.Windows.Forms.GroupBox
+	Public WithEvents _tabMain_TabPage3 As System.Windows.Forms.TabPage
+	Public WithEvents tabMain As System.Windows.Forms.TabControl
+	Public WithEvents tmrRefresh As System.Windows.Forms.Timer
+	Public WithEvents _tmrJob_0 As System.Windows.Forms.Timer
+	Public WithEvents ilsIcons As System.Windows.Forms.ImageList
+	Public WithEvents WebBrowser As System.Windows.Forms.WebBrowser
+	Public WithEvents mnuFileNew As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuFileOpen As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuFileSave As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuFileSaveAs As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents _mnuNull0_0 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents mnuFileExit As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuEditCut As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuEditCopy As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuEditPaste As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuEditClear As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents _mnuNull2_1 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents mnuEditPreferences As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuEditADO As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuNull3 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents mnuEditRefresh As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuEdit As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuHelpHelp As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuNull4 As System.Windows.Forms.ToolStripSeparator
+	Public WithEvents mnuHelpAbout As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuHelp As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuActionPause As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuActionResume As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuActionClone As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuActionCancel As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuActionDelete As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents mnuAction As System.Windows.Forms.ToolStripMenuItem
+	Public WithEvents MainMenu1 As System.Windows.Forms.MenuStrip
+End Class

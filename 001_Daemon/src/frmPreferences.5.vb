@@ -1,0 +1,199 @@
+Option Strict Off
+Option Explicit On
+Imports VB = Microsoft.VisualBasic
+Imports System.Data.OleDb
+Imports System.Data.Odbc
+Imports System.Collections.Generic
+Imports System.IO
+Imports System.Text
+Imports MascotDaemonLib
+Imports MascotDaemonLib.MascotDaemonFile
+Imports MascotDaemonLib.MascotToolsFile
+Imports MascotDaemonLib.MascotToolsFile.MascotToolFile
+Imports Daemon.modCollectionExtn
+
+Partial Friend Class frmPreferences
+    Inherits System.Windows.Forms.Form
+    ''' <summary>
+    ''' Restores every table in the XML backup except the version table, one INSERT per row. Returns
+    ''' False after showing a message on the first failure; rows already inserted are not removed
+    ''' here.
+    ''' </summary>
+    Private Function PopulateTables(ByRef command As Object, ByVal m_EscapeBackSlashes As Boolean, ByVal sFileName As String) As Boolean
+
+        Dim fs As New FileStream(sFileName, FileMode.Open)
+        Dim ds As DataSet = New DataSet("TaskDbDataSet")
+        ds.ReadXml(fs)
+        fs.Close()
+        Dim strTableNameInternal As String = ""
+
+        ' Case-insensitive, so backup table names match the database's table names whatever their
+        ' case.
+        Dim existingTables As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Try
+            Dim schemaTables As DataTable = command.Connection.GetSchema("Tables")
+            For Each schemaRow As DataRow In schemaTables.Rows
+                existingTables.Add(schemaRow("TABLE_NAME").ToString())
+            Next
+        Catch exp As Exception
+            MsgBox(exp.Message, vbOKOnly, "Mascot Daemon")
+            Return False
+        End Try
+
+        For Each dt As DataTable In ds.Tables
+            ' The version table is skipped, so it keeps the database's own version rather than the
+            ' backup's.
+            If UCase(dt.TableName) = UCase("Mascot_Daemon_DB_ver") Then
+                Continue For
+            End If
+            Dim oldDt As New DataTable
+            If Not existingTables.Contains(dt.TableName) Then
+                MsgBox("Table not found: " & dt.TableName, vbOKOnly, "Mascot Daemon")
+                Return False
+            End If
+            ' The target column layout is fetched again only when the table name changes.
+            If dt.TableName <> strTableNameInternal Then
+                ' "where 1=2" returns no rows, only the column layout. Backup columns the table
+                ' lacks are then left out of the INSERT.
+                command.CommandText = "SELECT * FROM " & dt.TableName & " where 1=2"
+                If iOdbcDbEngine = 5 Then
+                    Dim da = New VistaDB.Provider.VistaDBDataAdapter(command)
+                    Try
+                        da.Fill(oldDt)
+                    Catch exp As Exception
+                        MsgBox(exp.Message, vbOKOnly, "Mascot Daemon")
+                        Return False
+                    End Try
+                Else
+                    Dim da = New OdbcDataAdapter(command)
+                    Try
+                        da.Fill(oldDt)
+                    Catch exp As Exception
+                        MsgBox(exp.Message, vbOKOnly, "Mascot Daemon")
+                        Return False
+                    End Try
+                End If
+                strTableNameInternal = dt.TableName
+            End If
+
+            For Each dr As DataRow In dt.Rows
+                Dim sb As Text.StringBuilder = New Text.StringBuilder()
+                sb.AppendFormat("insert into {0} (", dt.TableName)
+                For Each dc As DataColumn In dt.Columns
+                    If oldDt.Columns.Contains(dc.ColumnName) Then
+                        sb.AppendFormat("{0}, ", dc.ColumnName)
+                    End If
+                Next
+                sb.Remove(sb.Length - 2, 2)
+                sb.Append(") values (")
+                For Each dc As DataColumn In dt.Columns
+                    If oldDt.Columns.Contains(dc.ColumnName) Then
+                        Select Case dc.DataType.Name
+                            Case "String", "Char"
+                                ' Empty text is inserted as '' rather than NULL. Empty dates and
+                                ' other values become NULL below.
+                                If String.IsNullOrEmpty(dr(dc.Ordinal).ToString()) Then
+                                    sb.Append("'', ")
+                                Else
+                                    Dim sTemp As Text.StringBuilder = New Text.StringBuilder(dr(dc.Ordinal).ToString())
+                                    ' Quotes are doubled before any backslash escaping, and both
+                                    ' happen before the outer quotes are added.
+                                    sTemp.Replace("'", "''")
+                                    If m_EscapeBackSlashes Then
+                                        sTemp.Replace("\", "\\")
+                                    End If
+                                    sTemp.Insert(0, "'")
+                                    sTemp.Append("'")
+                                    Dim myString = sTemp.ToString()
+                                    ' 4002 is 4000 characters plus the two quotes. The quotes are
+                                    ' stripped and the text is joined from 4000-character to_nclob
+                                    ' pieces; for example, 9000 characters gives pieces of 4000,
+                                    ' 4000 and 1000.
+                                    If Len(myString) > 4002 And iOdbcDbEngine = 3 Then
+                                        myString = Mid(myString, 2, Len(myString) - 2)
+                                        For myStart As Integer = 1 To Len(myString) Step 4000
+                                            sb.AppendFormat("to_nclob('{0}') || ", Mid(myString, myStart, 4000))
+                                        Next
+                                        ' Drops the trailing " || " left after the last piece.
+                                        sb.Remove(sb.Length - 4, 4)
+                                        sb.Append(", ")
+                                    ElseIf (iOdbcDbEngine = 1 Or iOdbcDbEngine = 3) Then
+                                        sb.AppendFormat("N{0}, ", myString)
+                                    Else
+                                        sb.AppendFormat("{0}, ", myString)
+                                    End If
+                                End If
+                            Case "DateTime"
+                                If String.IsNullOrEmpty(dr(dc.Ordinal).ToString()) Then
+                                    sb.Append("NULL, ")
+                                Else
+                                    ' The date is written as yyyy/MM/dd HH:mm:ss. The TO_DATE mask
+                                    ' below must match this format.
+                                    Dim strTmp = String.Format("'{0}'", CDate(dr(dc.Ordinal).ToString()).ToString("yyyy/MM/dd HH:mm:ss"))
+                                    If iOdbcDbEngine = 3 Then
+                                        strTmp = "TO_DATE(" & strTmp & ", 'YYYY/MM/DD HH24:MI:SS')"
+                                    End If
+                                    sb.AppendFormat("{0}, ", strTmp)
+                                End If
+                            Case Else
+                                ' DBNull gives an empty ToString, so IsNumericOrBooleanValue never
+                                ' sees DBNull.
+                                If String.IsNullOrEmpty(dr(dc.Ordinal).ToString()) Then
+                                    sb.Append("NULL, ")
+                                ElseIf IsNumericOrBooleanValue(dr(dc.Ordinal)) Then
+                                    ' Numbers and booleans go in unquoted as their ToString text.
+                                    sb.AppendFormat("{0}, ", dr(dc.Ordinal).ToString())
+                                Else
+                                    sb.AppendFormat("'{0}', ", dr(dc.Ordinal).ToString().Replace("'", "''"))
+                                End If
+                        End Select
+                    End If
+                Next
+                ' Drops the trailing ", " after the last value.
+                sb.Remove(sb.Length - 2, 2)
+                sb.Append(")")
+                Try
+                    command.CommandText = sb.ToString()
+                    command.ExecuteNonQuery()
+                Catch exp As Exception
+                    MsgBox(exp.Message & vbNewLine & vbNewLine & sb.ToString(), vbOKOnly, "Mascot Daemon")
+                    Return False
+                End Try
+            Next
+        Next
+
+        Return True
+
+    End Function
+
+    Private Shared Function IsNumericOrBooleanValue(ByVal value As Object) As Boolean
+        Select Case Type.GetTypeCode(value.GetType())
+            Case TypeCode.Byte, TypeCode.SByte, TypeCode.Int16, TypeCode.UInt16, TypeCode.Int32, TypeCode.UInt32,
+                 TypeCode.Int64, TypeCode.UInt64, TypeCode.Single, TypeCode.Double, TypeCode.Decimal, TypeCode.Boolean
+                Return True
+        End Select
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Returns an empty string if the dialog is cancelled.
+    ''' </summary>
+    Private Function SelectBackupFile() As String
+        frmMain.dlgFileOpen.Title = "Browse for Backup file"
+        frmMain.dlgFileOpen.Filter = "(*.xml)|*.xml"
+        frmMain.dlgFileOpen.FileName = ""
+        frmMain.dlgFileOpen.CheckFileExists = True
+        frmMain.dlgFileOpen.CheckPathExists = True
+        frmMain.dlgFileOpen.InitialDirectory = myAppDataPath
+        If (frmMain.dlgFileOpen.ShowDialog() = DialogResult.OK) Then
+            Return frmMain.dlgFileOpen.FileName
+        End If
+        Return ""
+
+    End Function
+
+    Private Sub Label3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label3.Click
+
+    End Sub
+
+End Class
