@@ -47,18 +47,18 @@ Public Class DaemonDataField
 
             Case eDaemonDataFieldType.eDate
                 ' The Oracle TO_DATE mask below matches this format string field for field.
-                sTmp = String.Format("'{0}'", CDate(Value).ToString("yyyy/MM/dd HH:mm:ss"))
+                sTmp = String.Format("'{0}'", CDate(Value).ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
                 If conn.DbEngine = eDatabaseType.eOracle Then
                     sTmp = "TO_DATE(" & sTmp & ", 'YYYY/MM/DD HH24:MI:SS')"
                 End If
 
-            Case eDaemonDataFieldType.eNumeric, eDaemonDataFieldType.eInteger
+            Case eDaemonDataFieldType.eShort, eDaemonDataFieldType.eInteger
                 ' CInt rounds any fraction to the nearest integer and throws OverflowException
                 ' outside the Int32 range. Invariant culture keeps the digits free of group
                 ' separators.
                 sTmp = CInt(Value).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
-            Case eDaemonDataFieldType.eFloat
+            Case eDaemonDataFieldType.eSingle
                 ' Invariant culture always writes "." as the decimal point, whatever the machine
                 ' locale.
                 sTmp = CSng(Value).ToString(System.Globalization.CultureInfo.InvariantCulture)

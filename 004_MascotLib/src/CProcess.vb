@@ -608,7 +608,7 @@ Public Class MascotLog
     Private Sub OpenForReading()
         ' Open stream to read the log file.
         Dim sFullPath As String
-        Using oPrefs As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences")
+        Using oPrefs As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", False)
             sFullPath = CStr(oPrefs.GetValue("AppDataPath"))
             sFullPath = Path.Combine(sFullPath, "Mascot_Daemon_Event_Log.csv")
         End Using
@@ -641,6 +641,8 @@ Public Class MascotLog
             Using oPrefs As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", False)
                 m_twLogFile = New StreamWriter(Path.Combine(CStr(oPrefs.GetValue("AppDataPath")), "Mascot_Daemon_Event_Log.csv"),
                                                True, System.Text.Encoding.Unicode)
+                ' A new log starts with the header line the reader skips.
+                If DirectCast(m_twLogFile, StreamWriter).BaseStream.Length = 0 Then m_twLogFile.WriteLine("Category,Time,Date,TaskUID,Label,DataFile,Message")
             End Using
         Catch ex As Exception
             Me.AddEvent(eEventLevel.eError, 0, String.Empty, String.Empty, String.Format("(MDS1086) Failed to open Mascot Daemon log file for writing: {0}", ex.Message), True)

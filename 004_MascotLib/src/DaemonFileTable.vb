@@ -9,7 +9,7 @@ Public Class DaemonFileTable
     Implements IDaemonDataSource
     Private m_FileSet As DaemonFileMethods = Nothing
     Private m_iTaskID As Integer = 0
-    Private Const m_ksSource As String = "Table name"
+    Private Const m_ksSource As String = "Mascot_Daemon_Files"
     ''' <summary>
     ''' Cached highest file number. Zero means the next AddNew reads the maximum from the database
     ''' first.

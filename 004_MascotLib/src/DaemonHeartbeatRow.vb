@@ -17,7 +17,7 @@ Public Class DaemonHeartbeatRow
         End Get
         Set(ByVal Value As Nullable(Of Integer))
             m_row_number = Value
-            MyBase.Field("row_number") = New DaemonDataField(Value, eDaemonDataFieldType.INT_TYPE)
+            MyBase.Field("row_number") = New DaemonDataField(Value, eDaemonDataFieldType.eInteger)
             Dirty = True
         End Set
 
@@ -29,7 +29,7 @@ Public Class DaemonHeartbeatRow
         End Get
         Set(ByVal Value As String)
             m_computer_name = Value
-            MyBase.Field("computer_name") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("computer_name") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -41,7 +41,7 @@ Public Class DaemonHeartbeatRow
         End Get
         Set(ByVal Value As Nullable(Of Date))
             m_last_modified = Value
-            MyBase.Field("last_modified") = New DaemonDataField(Value, eDaemonDataFieldType.DATE_TYPE)
+            MyBase.Field("last_modified") = New DaemonDataField(Value, eDaemonDataFieldType.eDate)
             Dirty = True
         End Set
 

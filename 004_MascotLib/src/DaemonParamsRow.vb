@@ -40,6 +40,11 @@ Public Class DaemonParamsRow
     Private m_PEP_ISOTOPE_ERROR As Nullable(Of Integer) = Nothing
     Private m_DECOY As String = Nothing
     Private m_ERRORTOLERANT As String = Nothing
+    Private m_TARGET_FDR_PERCENT As String = Nothing
+    Private m_CROSSLINKING As String = Nothing
+    Private m_ET_CLASSIFICATIONS As String = Nothing
+    Private m_PERCOLATE As String = Nothing
+    Private m_ML_ADAPTER_PARAM As String = Nothing
     Private m_msm_user_name As String = Nothing
     Private m_msm_group_name As String = Nothing
     Private m_mascot_server As String = Nothing
@@ -53,7 +58,7 @@ Public Class DaemonParamsRow
             m_parameter_set_label = Value
             ' Each key repeats the property name, except the two msm_ properties. Renaming a
             ' property does not change its key unless this string is changed too.
-            MyBase.Field("parameter_set_label") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("parameter_set_label") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -65,7 +70,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_COM = Value
-            MyBase.Field("COM") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("COM") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -81,7 +86,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As Nullable(Of Single))
             m_SEG = Value
-            MyBase.Field("SEG") = New DaemonDataField(Value, eDaemonDataFieldType.FLOAT_TYPE)
+            MyBase.Field("SEG") = New DaemonDataField(Value, eDaemonDataFieldType.eSingle)
             Dirty = True
         End Set
 
@@ -96,7 +101,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As Nullable(Of Single))
             m_TOL = Value
-            MyBase.Field("TOL") = New DaemonDataField(Value, eDaemonDataFieldType.FLOAT_TYPE)
+            MyBase.Field("TOL") = New DaemonDataField(Value, eDaemonDataFieldType.eSingle)
             Dirty = True
         End Set
 
@@ -108,7 +113,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_TOLU = Value
-            MyBase.Field("TOLU") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("TOLU") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -120,7 +125,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As Nullable(Of Single))
             m_ITOL = Value
-            MyBase.Field("ITOL") = New DaemonDataField(Value, eDaemonDataFieldType.FLOAT_TYPE)
+            MyBase.Field("ITOL") = New DaemonDataField(Value, eDaemonDataFieldType.eSingle)
             Dirty = True
         End Set
 
@@ -132,7 +137,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_ITOLU = Value
-            MyBase.Field("ITOLU") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("ITOLU") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -148,7 +153,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As Nullable(Of Integer))
             m_PFA = Value
-            MyBase.Field("PFA") = New DaemonDataField(Value, eDaemonDataFieldType.INT_TYPE)
+            MyBase.Field("PFA") = New DaemonDataField(Value, eDaemonDataFieldType.eInteger)
             Dirty = True
         End Set
 
@@ -160,7 +165,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_DB = Value
-            MyBase.Field("DB") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("DB") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -172,7 +177,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_MODS = Value
-            MyBase.Field("MODS") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("MODS") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -184,7 +189,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_MASS = Value
-            MyBase.Field("MASS") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("MASS") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -196,7 +201,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_CLE = Value
-            MyBase.Field("CLE") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("CLE") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -208,7 +213,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_SEARCH = Value
-            MyBase.Field("SEARCH") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("SEARCH") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -220,7 +225,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_USERNAME = Value
-            MyBase.Field("USERNAME") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("USERNAME") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -232,7 +237,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_USEREMAIL = Value
-            MyBase.Field("USEREMAIL") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("USEREMAIL") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -244,7 +249,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_CHARGE = Value
-            MyBase.Field("CHARGE") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("CHARGE") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -256,7 +261,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As Nullable(Of Integer))
             m_REPORT = Value
-            MyBase.Field("REPORT") = New DaemonDataField(Value, eDaemonDataFieldType.INT_TYPE)
+            MyBase.Field("REPORT") = New DaemonDataField(Value, eDaemonDataFieldType.eInteger)
             Dirty = True
         End Set
 
@@ -268,7 +273,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_OVERVIEW = Value
-            MyBase.Field("OVERVIEW") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("OVERVIEW") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -280,7 +285,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_FORMAT = Value
-            MyBase.Field("FORMAT") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("FORMAT") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -292,7 +297,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_IT_MODS = Value
-            MyBase.Field("IT_MODS") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("IT_MODS") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -304,7 +309,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As Nullable(Of Single))
             m_PRECURSOR = Value
-            MyBase.Field("PRECURSOR") = New DaemonDataField(Value, eDaemonDataFieldType.FLOAT_TYPE)
+            MyBase.Field("PRECURSOR") = New DaemonDataField(Value, eDaemonDataFieldType.eSingle)
             Dirty = True
         End Set
 
@@ -316,7 +321,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_TAXONOMY = Value
-            MyBase.Field("TAXONOMY") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("TAXONOMY") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -328,7 +333,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_REPTYPE = Value
-            MyBase.Field("REPTYPE") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("REPTYPE") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -340,7 +345,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_ICAT = Value
-            MyBase.Field("ICAT") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("ICAT") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -352,7 +357,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_INSTRUMENT = Value
-            MyBase.Field("INSTRUMENT") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("INSTRUMENT") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -364,7 +369,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_QUANTITATION = Value
-            MyBase.Field("QUANTITATION") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("QUANTITATION") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -376,7 +381,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As Nullable(Of Integer))
             m_PEP_ISOTOPE_ERROR = Value
-            MyBase.Field("PEP_ISOTOPE_ERROR") = New DaemonDataField(Value, eDaemonDataFieldType.INT_TYPE)
+            MyBase.Field("PEP_ISOTOPE_ERROR") = New DaemonDataField(Value, eDaemonDataFieldType.eInteger)
             Dirty = True
         End Set
 
@@ -388,7 +393,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_DECOY = Value
-            MyBase.Field("DECOY") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("DECOY") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -400,7 +405,67 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_ERRORTOLERANT = Value
-            MyBase.Field("ERRORTOLERANT") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("ERRORTOLERANT") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
+            Dirty = True
+        End Set
+
+    End Property
+
+    Public Property TARGET_FDR_PERCENT() As String
+        Get
+            Return m_TARGET_FDR_PERCENT
+        End Get
+        Set(ByVal Value As String)
+            m_TARGET_FDR_PERCENT = Value
+            MyBase.Field("TARGET_FDR_PERCENT") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
+            Dirty = True
+        End Set
+
+    End Property
+
+    Public Property CROSSLINKING() As String
+        Get
+            Return m_CROSSLINKING
+        End Get
+        Set(ByVal Value As String)
+            m_CROSSLINKING = Value
+            MyBase.Field("CROSSLINKING") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
+            Dirty = True
+        End Set
+
+    End Property
+
+    Public Property ET_CLASSIFICATIONS() As String
+        Get
+            Return m_ET_CLASSIFICATIONS
+        End Get
+        Set(ByVal Value As String)
+            m_ET_CLASSIFICATIONS = Value
+            MyBase.Field("ET_CLASSIFICATIONS") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
+            Dirty = True
+        End Set
+
+    End Property
+
+    Public Property PERCOLATE() As String
+        Get
+            Return m_PERCOLATE
+        End Get
+        Set(ByVal Value As String)
+            m_PERCOLATE = Value
+            MyBase.Field("PERCOLATE") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
+            Dirty = True
+        End Set
+
+    End Property
+
+    Public Property ML_ADAPTER_PARAM() As String
+        Get
+            Return m_ML_ADAPTER_PARAM
+        End Get
+        Set(ByVal Value As String)
+            m_ML_ADAPTER_PARAM = Value
+            MyBase.Field("ML_ADAPTER_PARAM") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -414,7 +479,7 @@ Public Class DaemonParamsRow
             m_msm_user_name = Value
             ' The key here is msuser_name, not the property name. Code that reads fields by key
             ' must use msuser_name.
-            MyBase.Field("msuser_name") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("msuser_name") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -426,7 +491,7 @@ Public Class DaemonParamsRow
         Set(ByVal Value As String)
             m_msm_group_name = Value
             ' Likewise, the key is msgroup_name, not the property name.
-            MyBase.Field("msgroup_name") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("msgroup_name") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -438,7 +503,7 @@ Public Class DaemonParamsRow
         End Get
         Set(ByVal Value As String)
             m_mascot_server = Value
-            MyBase.Field("mascot_server") = New DaemonDataField(Value, eDaemonDataFieldType.STRING_TYPE)
+            MyBase.Field("mascot_server") = New DaemonDataField(Value, eDaemonDataFieldType.eString)
             Dirty = True
         End Set
 
@@ -452,7 +517,7 @@ Public Class DaemonParamsRow
             m_last_modified = Value
             ' Setting last_modified marks the row dirty on its own, so stamping it alone is enough
             ' for Update to send the row.
-            MyBase.Field("last_modified") = New DaemonDataField(Value, eDaemonDataFieldType.DATE_TYPE)
+            MyBase.Field("last_modified") = New DaemonDataField(Value, eDaemonDataFieldType.eDate)
             Dirty = True
         End Set
 

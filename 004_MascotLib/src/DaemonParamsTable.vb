@@ -82,6 +82,11 @@ Public Class DaemonParamsTable
             .PEP_ISOTOPE_ERROR = DBHelper.GetFieldInteger(dr("PEP_ISOTOPE_ERROR"))
             .DECOY = DBHelper.GetFieldString(dr("DECOY"))
             .ERRORTOLERANT = DBHelper.GetFieldString(dr("ERRORTOLERANT"))
+            .TARGET_FDR_PERCENT = DBHelper.GetFieldString(dr("TARGET_FDR_PERCENT"))
+            .CROSSLINKING = DBHelper.GetFieldString(dr("CROSSLINKING"))
+            .ET_CLASSIFICATIONS = DBHelper.GetFieldString(dr("ET_CLASSIFICATIONS"))
+            .PERCOLATE = DBHelper.GetFieldString(dr("PERCOLATE"))
+            .ML_ADAPTER_PARAM = DBHelper.GetFieldString(dr("ML_ADAPTER_PARAM"))
             .last_modified = DBHelper.GetFieldDate(dr("last_modified"))
             ' Only the view supplies msuser_name, msgroup_name and mascot_server. Reading a
             ' missing column from a DataRow throws, so rows from the base table skip these three

@@ -38,7 +38,7 @@ Public Class DaemonResultRow
             m_result_number = Value
             ' The Field key is the same column name CreateDaemonResult reads, so renaming one
             ' means renaming the other.
-            Field("result_number") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.Integer)
+            Field("result_number") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eInteger)
             ' The flag is set even when the new value equals the old one, so any assignment makes
             ' the row eligible for Update.
             Dirty = True
@@ -53,7 +53,7 @@ Public Class DaemonResultRow
             m_task_UID = Value
             ' DeleteForTaskID matches rows on this value and calls .Value on it, so it should be
             ' set on every stored row.
-            Field("task_UID") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.Integer)
+            Field("task_UID") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eInteger)
             Dirty = True
         End Set
     End Property
@@ -64,7 +64,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_accession = Value
-            Field("accession") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("accession") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -75,7 +75,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As Nullable(Of Integer))
             m_hit_mass = Value
-            Field("hit_mass") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.Integer)
+            Field("hit_mass") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eInteger)
             Dirty = True
         End Set
     End Property
@@ -86,7 +86,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As Nullable(Of Integer))
             m_hit_score = Value
-            Field("hit_score") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.Integer)
+            Field("hit_score") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eInteger)
             Dirty = True
         End Set
     End Property
@@ -97,7 +97,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_title_text = Value
-            Field("title_text") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("title_text") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -108,7 +108,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_seq_database = Value
-            Field("seq_database") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("seq_database") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -119,7 +119,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_input_data_file = Value
-            Field("input_data_file") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("input_data_file") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -130,7 +130,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_result_url = Value
-            Field("result_url") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("result_url") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -142,7 +142,7 @@ Public Class DaemonResultRow
         Set(ByVal Value As Nullable(Of Date))
             m_submitted = Value
             ' Dates are sent as SqlTimeStamp fields, the same as returned.
-            Field("submitted") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.SqlTimeStamp)
+            Field("submitted") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eDate)
             Dirty = True
         End Set
     End Property
@@ -153,7 +153,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As Nullable(Of Date))
             m_returned = Value
-            Field("returned") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.SqlTimeStamp)
+            Field("returned") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eDate)
             Dirty = True
         End Set
     End Property
@@ -164,7 +164,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_result_comment = Value
-            Field("result_comment") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("result_comment") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -177,7 +177,7 @@ Public Class DaemonResultRow
             m_auto_print = Value
             ' This is sent as a Bit field, while the table loader reads the column with
             ' GetFieldBoolean because the parent store keeps it as an integer.
-            Field("auto_print") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.Bit)
+            Field("auto_print") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eBoolean)
             Dirty = True
         End Set
     End Property
@@ -188,7 +188,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_distiller_project = Value
-            Field("distiller_project") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("distiller_project") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -199,7 +199,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_event_log_message = Value
-            Field("event_log_message") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("event_log_message") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property
@@ -210,7 +210,7 @@ Public Class DaemonResultRow
         End Get
         Set(ByVal Value As String)
             m_mascot_task_id = Value
-            Field("mascot_task_id") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.TextString)
+            Field("mascot_task_id") = New MascotDataAccess.DaemonDataField(Value, MascotDataAccess.eDaemonDataFieldType.eString)
             Dirty = True
         End Set
     End Property

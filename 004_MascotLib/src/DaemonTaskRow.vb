@@ -90,7 +90,7 @@ Public Class DaemonTaskRow
       ' The string key is the column name and the type tag says how the value is stored. Renaming
       ' the property does not change the key, and a key that differs from the column splits the
       ' saved field from the loaded one.
-      Me.Field("task_UID") = New DaemonDataField(value, eDaemonDataFieldType.type_integer)
+      Me.Field("task_UID") = New DaemonDataField(value, eDaemonDataFieldType.eInteger)
       ' Dirty is set on every assignment, even when the new value equals the old one, so writing
       ' the same value still marks the row for saving.
       Me.Dirty = True
@@ -102,7 +102,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_task_label = value
-      Me.Field("task_label") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("task_label") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -112,7 +112,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_parameter_set = value
-      Me.Field("parameter_set") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("parameter_set") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -122,7 +122,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_import_filter = value
-      Me.Field("import_filter") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("import_filter") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -132,7 +132,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_filter_options = value
-      Me.Field("filter_options") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("filter_options") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -142,7 +142,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_schedule_type = value
-      Me.Field("schedule_type") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("schedule_type") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -152,7 +152,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_new_files_only = value
-      Me.Field("new_files_only") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("new_files_only") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -164,7 +164,7 @@ Public Class DaemonTaskRow
       m_start_time = value
       ' A Nothing start time is registered as a field too, so clearing the value is recorded like
       ' any other change.
-      Me.Field("start_time") = New DaemonDataField(value, eDaemonDataFieldType.type_Date)
+      Me.Field("start_time") = New DaemonDataField(value, eDaemonDataFieldType.eDate)
       Me.Dirty = True
     End Set
   End Property
@@ -174,7 +174,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_monitor_directory = value
-      Me.Field("monitor_directory") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("monitor_directory") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -184,7 +184,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_monitor_filename = value
-      Me.Field("monitor_filename") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("monitor_filename") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -196,7 +196,7 @@ Public Class DaemonTaskRow
       m_follow_up = value
       ' follow_up and search_priority are Int16 and use type_Int16, not type_integer. The type tag
       ' must keep matching the property's width.
-      Me.Field("follow_up") = New DaemonDataField(value, eDaemonDataFieldType.type_Int16)
+      Me.Field("follow_up") = New DaemonDataField(value, eDaemonDataFieldType.eShort)
       Me.Dirty = True
     End Set
   End Property
@@ -206,7 +206,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Integer))
       m_fu_score = value
-      Me.Field("fu_score") = New DaemonDataField(value, eDaemonDataFieldType.type_integer)
+      Me.Field("fu_score") = New DaemonDataField(value, eDaemonDataFieldType.eInteger)
       Me.Dirty = True
     End Set
   End Property
@@ -216,7 +216,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_fu_repeat = value
-      Me.Field("fu_repeat") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("fu_repeat") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -226,7 +226,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Integer))
       m_fu_number = value
-      Me.Field("fu_number") = New DaemonDataField(value, eDaemonDataFieldType.type_integer)
+      Me.Field("fu_number") = New DaemonDataField(value, eDaemonDataFieldType.eInteger)
       Me.Dirty = True
     End Set
   End Property
@@ -236,7 +236,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_fu_interval = value
-      Me.Field("fu_interval") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("fu_interval") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -246,7 +246,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_fu_move = value
-      Me.Field("fu_move") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("fu_move") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -256,7 +256,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_fu_discard = value
-      Me.Field("fu_discard") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("fu_discard") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -266,7 +266,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_fu_task = value
-      Me.Field("fu_task") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("fu_task") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -276,7 +276,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_task_status = value
-      Me.Field("task_status") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("task_status") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -286,7 +286,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_sub_directories = value
-      Me.Field("sub_directories") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("sub_directories") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -296,7 +296,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_user_name = value
-      Me.Field("user_name") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("user_name") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -306,7 +306,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_computer_name = value
-      Me.Field("computer_name") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("computer_name") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -316,7 +316,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_auto_print = value
-      Me.Field("auto_print") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("auto_print") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -326,7 +326,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_pre_task_command = value
-      Me.Field("pre_task_command") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("pre_task_command") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -336,7 +336,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_pre_task_wait = value
-      Me.Field("pre_task_wait") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("pre_task_wait") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -346,7 +346,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_pre_task_halt = value
-      Me.Field("pre_task_halt") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("pre_task_halt") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -356,7 +356,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_pre_search_command = value
-      Me.Field("pre_search_command") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("pre_search_command") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -366,7 +366,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_pre_search_wait = value
-      Me.Field("pre_search_wait") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("pre_search_wait") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -376,7 +376,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_pre_search_halt = value
-      Me.Field("pre_search_halt") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("pre_search_halt") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -386,7 +386,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_post_search_command = value
-      Me.Field("post_search_command") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("post_search_command") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -396,7 +396,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_post_search_wait = value
-      Me.Field("post_search_wait") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("post_search_wait") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -406,7 +406,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_post_search_halt = value
-      Me.Field("post_search_halt") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("post_search_halt") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -416,7 +416,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_post_task_command = value
-      Me.Field("post_task_command") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("post_task_command") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -426,7 +426,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_post_task_wait = value
-      Me.Field("post_task_wait") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("post_task_wait") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -436,7 +436,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_post_task_halt = value
-      Me.Field("post_task_halt") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("post_task_halt") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -446,7 +446,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_action_request = value
-      Me.Field("action_request") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("action_request") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -456,7 +456,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_action_response = value
-      Me.Field("action_response") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("action_response") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -466,7 +466,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Boolean))
       m_merge_data_files = value
-      Me.Field("merge_data_files") = New DaemonDataField(value, eDaemonDataFieldType.type_Boolean)
+      Me.Field("merge_data_files") = New DaemonDataField(value, eDaemonDataFieldType.eBoolean)
       Me.Dirty = True
     End Set
   End Property
@@ -476,7 +476,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As Nullable(Of Int16))
       m_search_priority = value
-      Me.Field("search_priority") = New DaemonDataField(value, eDaemonDataFieldType.type_Int16)
+      Me.Field("search_priority") = New DaemonDataField(value, eDaemonDataFieldType.eShort)
       Me.Dirty = True
     End Set
   End Property
@@ -486,7 +486,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_mascot_user_id = value
-      Me.Field("mascot_user_id") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("mascot_user_id") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -497,7 +497,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_filter_fields = value
-      Me.Field("filter_fields") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("filter_fields") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -508,7 +508,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_export_fields = value
-      Me.Field("export_fields") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("export_fields") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -519,7 +519,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_start_after = value
-      Me.Field("start_after") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("start_after") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -534,7 +534,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_msm_user_name = value
-      Me.Field("msm_user_name") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("msm_user_name") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -545,7 +545,7 @@ Public Class DaemonTaskRow
     End Get
     Set(ByVal value As String)
       m_msm_group_name = value
-      Me.Field("msm_group_name") = New DaemonDataField(value, eDaemonDataFieldType.type_string)
+      Me.Field("msm_group_name") = New DaemonDataField(value, eDaemonDataFieldType.eString)
       Me.Dirty = True
     End Set
   End Property
@@ -575,7 +575,7 @@ Public Class DaemonTaskRow
     Catch exp As Exception
       ' Errors are logged with code MDS1049 and not rethrown. The caller gets the value reached so
       ' far and cannot tell that a failure happened.
-      g_Log.AddEvent(MascotLog.eEventLevel.eError, , , , "(MDS1049) : " & exp.Message)
+      g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, String.Empty, String.Empty, "(MDS1049) : " & exp.Message)
     End Try
     ' Returns True only when computer_name matches the machine name without regard to case, when
     ' computer_name is Nothing and the machine name is empty, or when a check throws before a

@@ -247,7 +247,7 @@ Public Class DaemonTaskTable
             dfc.Add(sFieldName & iNext.ToString,
                     New DaemonDataField(sFieldName,
                                         row(sFieldName),
-                                        eDaemonDataFieldType.dd_integer))
+                                        eDaemonDataFieldType.eString))
             iNext += 1
         Next
         Return dfc

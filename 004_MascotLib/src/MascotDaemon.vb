@@ -208,7 +208,7 @@ End Class
 
 Public Module Utilities
   Public g_Log As MascotLog = Nothing
-  Dim DirSepChar As String = System.IO.Path.DirectorySeparatorChar.ToString()
+  Public DirSepChar As String = System.IO.Path.DirectorySeparatorChar.ToString()
   Public g_bEventsToTable As Boolean = False
   Public g_bparametersFromFile As Boolean = True
   Public CopyEventLogToTable As Boolean = False
@@ -432,6 +432,16 @@ Public Module Utilities
 
     _process.WaitForExit()
     Return retVal
+  End Function
+
+  ' Completes when the process exits, or is cancelled with the token.
+  Public Function WaitForExitAsync(ByVal process As Process, Optional ByVal cancellationToken As System.Threading.CancellationToken = Nothing) As System.Threading.Tasks.Task
+    Dim tcs As New System.Threading.Tasks.TaskCompletionSource(Of Boolean)
+    process.EnableRaisingEvents = True
+    AddHandler process.Exited, Sub() tcs.TrySetResult(True)
+    cancellationToken.Register(Sub() tcs.TrySetCanceled())
+    If process.HasExited Then tcs.TrySetResult(True)
+    Return tcs.Task
   End Function
 
   Public Sub _TryToUpdate(ByVal Table As IDaemonDataSource)

@@ -147,6 +147,7 @@ Public Class PreferenceStore
         Try
             If m_key Is Nothing AndAlso bCreate Then
                 m_key = m_RootKey.CreateSubKey(Path.Combine(m_ksMascotDaemonRootKey, m_sLocation))
+                Try
                 Dim dirInfo As RegistrySecurity = m_key.GetAccessControl()
                 Dim secId As New SecurityIdentifier(WellKnownSidType.WorldSid, Nothing)
                 Dim secName As NTAccount = DirectCast(secId.Translate(GetType(NTAccount)), NTAccount)
@@ -158,6 +159,9 @@ Public Class PreferenceStore
                                       AccessControlType.Allow)
                 dirInfo.AddAccessRule(accRule)
                 m_key.SetAccessControl(dirInfo)
+                Catch ex As PlatformNotSupportedException
+                    ' Mono's registry keeps no access rules: the new key keeps its defaults.
+                End Try
             End If
         Catch ex As Exception
             Dim strMsg As String
