@@ -21,9 +21,9 @@ Friend Class frmChooseParamSetLabel
         ' The open combo is a drop-down list. Only the save combo can hold typed text with no
         ' selection, and that text is trimmed.
         If combo.SelectedIndex > -1 Then
-            modGlobal.ParamSetLabel = combo.SelectedItem.ToString
+            ParamSetLabel = combo.SelectedItem.ToString
         Else
-            modGlobal.ParamSetLabel = Trim(CStr(combo.Text))
+            ParamSetLabel = Trim(CStr(combo.Text))
         End If
         Me.Close()
 
@@ -35,12 +35,12 @@ Friend Class frmChooseParamSetLabel
 
         ' On entry ParamSetLabel holds the mode: "open", "delete", or anything else for save. On
         ' OK it returns the chosen name.
-        If modGlobal.ParamSetLabel = "open" Then
+        If ParamSetLabel = "open" Then
             Me.Text = "Open parameter set"
             cboParamSetOpen.Visible = True
             cboParamSetSave.Visible = False
             combo = cboParamSetOpen
-        ElseIf modGlobal.ParamSetLabel = "delete" Then
+        ElseIf ParamSetLabel = "delete" Then
             Me.Text = "Delete parameter set"
             cboParamSetOpen.Visible = True
             cboParamSetSave.Visible = False
@@ -53,11 +53,11 @@ Friend Class frmChooseParamSetLabel
             combo = cboParamSetSave
         End If
         ' Cleared so that Cancel returns an empty label. Only OK writes a name back.
-        modGlobal.ParamSetLabel = ""
+        ParamSetLabel = ""
 
 		' Alpha is already checked at design time, so setting it raises no event and the explicit
 		' call is what fills the list.
-		If modGlobal.parameterSortOrder = ParameterSortPreference.DateSortedDescending Then
+		If parameterSortOrder = ParameterSortPreference.DateSortedDescending Then
 			optParamSetSort_date.Checked = True
 			optParamSetSort_CheckedChanged(optParamSetSort_date, New System.EventArgs())
 		Else
@@ -86,9 +86,9 @@ Friend Class frmChooseParamSetLabel
 		If combo Is Nothing Then Exit Sub
 
 		If optParamSetSort_alpha.Checked = True Then
-			modGlobal.parameterSortOrder = ParameterSortPreference.AlphabeticalAsc
+			parameterSortOrder = ParameterSortPreference.AlphabeticalAsc
 		Else
-			modGlobal.parameterSortOrder = ParameterSortPreference.DateSortedDescending
+			parameterSortOrder = ParameterSortPreference.DateSortedDescending
 		End If
 
 		Using conn As New MascotDataAccess.MascotDBConnection(modGlobal.strADOConnect, modGlobal.iOdbcDbEngine)
@@ -97,7 +97,7 @@ Friend Class frmChooseParamSetLabel
 
 			' Cleared before refilling so that switching the order does not append duplicates.
 			combo.items.Clear()
-			If modGlobal.parameterSortOrder = ParameterSortPreference.DateSortedDescending Then
+			If parameterSortOrder = ParameterSortPreference.DateSortedDescending Then
 				daemonParamsTable.SortString = "last_modified DESC"
 			Else
 				daemonParamsTable.SortString = "parameter_set_label ASC"

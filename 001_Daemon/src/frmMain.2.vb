@@ -121,15 +121,15 @@ Partial Friend Class frmMain
     ''' value.
     ''' </summary>
     Private m_allMods As SortedList(Of String, String) = New SortedList(Of String, String)
-    Private m_allDB As SortedList(Of String, String) = New SortedList(Of String, String)
+    Friend m_allDB As SortedList(Of String, String) = New SortedList(Of String, String)
 #End Region
 
 #Region "Event Settings Code"
-    Private m_allModClasses As SortedList(Of String, String) = New SortedList(Of String, String)
+    Friend m_allModClasses As SortedList(Of String, String) = New SortedList(Of String, String)
     ''' <summary>
     ''' A List keeps insertion order and, unlike the sorted lists above, accepts duplicate entries.
     ''' </summary>
-    Private m_selectedETModClasses As List(Of String) = New List(Of String)
+    Friend m_selectedETModClasses As List(Of String) = New List(Of String)
 #End Region
 
     Private m_allMLAdapters As List(Of MachineLearningAdapter) = New List(Of MachineLearningAdapter)

@@ -301,7 +301,7 @@ Partial Friend Class frmMain
     ''' Resets every new-task control to its defaults and refills the lists from the server,
     ''' preferences and task database.
     ''' </summary>
-    Private Sub NewTaskForm()
+    Private Sub NewTaskForm() Handles cmdTaskNew.Click
 
         Dim idx As Short
         Dim iDefaultFilter As Short
@@ -326,7 +326,7 @@ Partial Friend Class frmMain
             End If
         End With
 
-        Using oPreferences As New PreferenceStore(PreferenceStore.eArea.Parameters, "Preferences", False)
+        Using oPreferences As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", False)
             With cboTaskFilter
                 .Items.Clear()
                 ' "--- None ---" is always the first item, so index 0 chosen below is valid even

@@ -68,7 +68,7 @@ Partial Friend Class frmMain
 
         Dim oObject As TreeNode = tvwStatus.Nodes("root").Nodes(sTaskUIDString)
         If Not oObject Is Nothing Then
-            tvwStatus.Nodes.Remove(oObject)
+            oObject.Remove()
         End If
         ' Re-raises the selection so the list view matches whatever node is now selected.
         tvwStatus_AfterSelect(tvwStatus, New TreeViewEventArgs(tvwStatus.SelectedNode))
@@ -78,7 +78,7 @@ Partial Friend Class frmMain
     Private Sub Sprog(ByRef ThisNode As TreeNode)
         ' Drops the placeholder child added by StatusRefresh before real results are added.
         If Microsoft.VisualBasic.Left(ThisNode.FirstNode().Name, 5) = "dummy" Then
-            tvwStatus.Nodes.Remove(ThisNode.FirstNode())
+            ThisNode.FirstNode().Remove()
         End If
 
         ' ThisNode = "task_x" - find tasks and put in results tree for that task
@@ -117,7 +117,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub StatusRefresh()
+    Private Sub StatusRefresh() Handles tmrRefresh.Tick, cmdStatusRefresh.Click, mnuEditRefresh.Click
         If indrag Then Exit Sub
 
         ' Only one refresh runs at a time. A MsgBox below pumps messages, so a timer tick can
@@ -277,7 +277,7 @@ Partial Friend Class frmMain
 
             'Examine the redundant or irrelevant Daemon Objects in the current Frame
             For Each supple As TreeNode In StatusDaemonFull.Values
-                tvwStatus.Nodes.Remove(supple)
+                supple.Remove()
                 DoneChangeForRefresh = True
             Next ' supple
 

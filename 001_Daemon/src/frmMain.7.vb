@@ -139,7 +139,7 @@ Partial Friend Class frmMain
         If optTaskSched_timed.Checked Then optTaskSched_CheckedChanged(optTaskSched_timed, e)
     End Sub
 
-    Private Sub optTaskSched_after_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub optTaskSched_after_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles optTaskSched_after.CheckedChanged
         If optTaskSched_after.Checked Then optTaskSched_CheckedChanged(optTaskSched_after, e)
     End Sub
 
@@ -171,7 +171,7 @@ Partial Friend Class frmMain
         Next
     End Sub
 
-    Private Sub cmdTaskExport_Click(sender As Object, e As EventArgs)
+    Private Sub cmdTaskExport_Click(sender As Object, e As EventArgs) Handles cmdTaskExport.Click
         Dim fExport As frmOptionsExport
         fExport = New frmOptionsExport
         fExport.ShowDialog()
@@ -311,11 +311,11 @@ Partial Friend Class frmMain
         cboTaskFUTask.SelectedIndex = iItemFound
     End Sub
 
-    Private Sub cboTaskStartAfter_DropDown(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cboTaskStartAfter_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboTaskStartAfter.DropDown
         cboTaskStartAfter_EnabledChanged(sender, e)
     End Sub
 
-    Private Sub cboTaskStartAfter_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cboTaskStartAfter_EnabledChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboTaskStartAfter.EnabledChanged
         Dim LastItem As String
         Dim iItemFound As Integer
 
@@ -362,7 +362,7 @@ Partial Friend Class frmMain
     End Sub
 
 
-    Private Sub cmdStatusFilters_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmdStatusFilters_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdStatusFilters.Click
         Dim fForm As frmFilters
         fForm = New frmFilters
         fForm.ShowDialog()
@@ -375,7 +375,7 @@ Partial Friend Class frmMain
         tvwStatus.Nodes(0).Expand()
     End Sub
 
-    Private Sub cmdParamDB_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub cmdParamDB_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdParamDB.Click
         Dim iReadIndex As Short
         Dim LastParamDB As Short
         Dim fform As frmDatabases
@@ -393,7 +393,7 @@ Partial Friend Class frmMain
         Next
     End Sub
 
-    Private Sub OpenToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub OpenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenToolStripMenuItem.Click
         Dim currentCursor As Cursor
         currentCursor = Me.Cursor
         Dim selectedItems As ListView.SelectedListViewItemCollection
@@ -470,7 +470,7 @@ Partial Friend Class frmMain
         Me.Cursor = currentCursor
     End Sub
 
-    Private Sub OpenInParameterEditorToolStripMenuItem_Click(sender As Object, e As EventArgs)
+    Private Sub OpenInParameterEditorToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenInParameterEditorToolStripMenuItem.Click
         ' The parameter tab is shown first. If unsaved edits exist and QuerySave returns False,
         ' the task editor comes back and nothing is opened.
         tabMain.SelectedIndex = 3

@@ -5,7 +5,7 @@ Partial Friend Class frmMain
 
 #Region "Sample mapping options"
 
-    Private Sub NewSampleMapToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub NewSampleMapToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles NewSampleMapToolStripMenuItem.Click
         Dim frmMap As New frmSampleMap
         frmMap.loadMap = False
         Dim tIDs As New List(Of Integer)
@@ -121,7 +121,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub LoadSampleMapToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs)
+    Private Sub LoadSampleMapToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles LoadSampleMapToolStripMenuItem.Click
 
         Dim sInFile As String = ""
 
@@ -181,20 +181,20 @@ Partial Friend Class frmMain
     End Sub
 #End Region
 
-    Private Sub cmdParamETModClasses_Click(sender As Object, e As System.Windows.Forms.MouseEventArgs)
+    Private Sub cmdParamETModClasses_Click(sender As Object, e As System.EventArgs) Handles cmdParamETModClasses.Click
         Dim fETMods As New frmModificationClasses()
         ' Shown modeless, so the main form stays usable.
         fETMods.Show()
     End Sub
 
-    Private Sub cmdParamETModClasses_EnabledChanged(sender As Object, e As System.EventArgs)
+    Private Sub cmdParamETModClasses_EnabledChanged(sender As Object, e As System.EventArgs) Handles cmdParamETModClasses.EnabledChanged
         'Whenever the Enabled property of cmdParamETModClasses changes, set the ToolTip
         If Me.cmdParamETModClasses.Enabled Then
             GUIHelper.SetETModClassesTooltip(Me.cmdParamETModClasses, ToolTip1, m_selectedETModClasses)
         End If
     End Sub
 
-    Private Sub cmdParamMLOptions_Click(sender As Object, e As EventArgs)
+    Private Sub cmdParamMLOptions_Click(sender As Object, e As EventArgs) Handles cmdParamMLOptions.Click
         Dim mlOptionsForm As FrmOptionsMachineLearning = New FrmOptionsMachineLearning
         mlOptionsForm.Owner = Me
         mlOptionsForm.StartPosition = FormStartPosition.CenterParent
@@ -210,7 +210,7 @@ Partial Friend Class frmMain
         GUIHelper.SetMLAdapterFeaturesTooltip(Me.cmdParamMLOptions, ToolTip1, m_allMLAdapters)
     End Sub
 
-    Private Sub chkParamPERCOLATE_CheckedChanged(sender As Object, e As EventArgs)
+    Private Sub chkParamPERCOLATE_CheckedChanged(sender As Object, e As EventArgs) Handles chkParamPERCOLATE.CheckedChanged
         ' Unchecking here raises CheckedChanged again. That second pass passes both checks because
         ' the box is then unchecked.
         If chkParamPERCOLATE.CheckState = CheckState.Checked And chkParamERRORTOLERANT.CheckState = CheckState.Checked Then
@@ -228,7 +228,7 @@ Partial Friend Class frmMain
         ParamDirty = True
     End Sub
 
-    Private Sub cmdParamMLOptions_EnabledChanged(sender As Object, e As EventArgs)
+    Private Sub cmdParamMLOptions_EnabledChanged(sender As Object, e As EventArgs) Handles cmdParamMLOptions.EnabledChanged
         'Whenever the Enabled property of cmdParamMLOptions changes, set the ToolTip
         If Me.cmdParamMLOptions.Enabled Then
             GUIHelper.SetMLAdapterFeaturesTooltip(Me.cmdParamMLOptions, ToolTip1, m_allMLAdapters)

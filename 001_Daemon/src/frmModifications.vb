@@ -23,7 +23,7 @@ Friend Class frmModifications
         Try
 
             ' Store prefs for modifications:
-            Using ps As New MascotLib.PreferenceStore(MascotLib.PreferenceStore.eArea.User, "Preferences", True)
+            Using ps As New MascotLib.PreferenceStore(MascotLib.PreferenceStore.eArea.eUser, "Preferences", True)
                 ' Saves the numeric CheckState value, which is read back with CShort when the form
                 ' loads. A failed save is ignored.
                 ps.SetValue("ShowAllMods", CStr(chkShowAllMods.CheckState))
@@ -67,7 +67,7 @@ Friend Class frmModifications
         Try
 
             ' Load prefs for modifications:
-            Using ps As New MascotLib.PreferenceStore(MascotLib.PreferenceStore.eArea.User, "Preferences", False)
+            Using ps As New MascotLib.PreferenceStore(MascotLib.PreferenceStore.eArea.eUser, "Preferences", False)
                 If ps.Exists AndAlso ps.GetValue("ShowAllMods") IsNot Nothing Then
                     ' If the stored value cannot be converted, the exception is caught and the
                     ' checkbox keeps its designer default of Unchecked.

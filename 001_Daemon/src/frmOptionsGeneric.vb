@@ -354,7 +354,7 @@ Friend Class frmOptionsGeneric
         oUtilXmlAccess.SetUtilityNode(Utility, oUtilNode)
 
 
-        Dim oPref As PreferenceStore = New PreferenceStore(PreferenceStore.eArea.FILE, "Preferences", False)
+        Dim oPref As PreferenceStore = New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", False)
 
         ' If saving throws, the preference store is still disposed, but the exception leaves the
         ' handler and Close is skipped.

@@ -170,7 +170,7 @@ Partial Friend Class frmPreferences
 		txtFollowerActionDelay.Text = "60" '1 minute delay between follower actions
 		txtTaskCheckInterval.Text = "15"    '15 second delay between checks for completed tasks
 
-		Using PrefStore = New PreferenceStore(PreferenceStore.eArea.User, "Preferences", False)
+		Using PrefStore = New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", False)
 			If PrefStore.Exists Then
 				RegFiles = PrefStore.GetAllSettings()
 			End If

@@ -13,13 +13,11 @@ Partial Friend Class frmPreferences
     ' ODBC driver and data source for tasks and searches db
     Private Sub cboOdbcDbEngine_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cboOdbcDbEngine.SelectedIndexChanged
 
-        Dim registry_key As RegistryKey
-
-        registry_key = Registry.LocalMachine.OpenSubKey("SOFTWARE\ODBC\ODBCINST.INI\ODBC Drivers", False)
+        Dim odbcDrivers() As String = OdbcDriverNames()
 
         cboOdbcDriver.Items.Clear()
 
-        If registry_key.ValueCount > 0 Then 'look for ODBC drivers for this database engine
+        If odbcDrivers.Length > 0 Then 'look for ODBC drivers for this database engine
             Dim sDbEngine As String = ""
             Select Case cboOdbcDbEngine.SelectedIndex
                 Case 0
@@ -37,7 +35,7 @@ Partial Friend Class frmPreferences
             End Select
 
             Dim odbcDriverKeyValue As String
-            For Each odbcDriverKeyValue In registry_key.GetValueNames()
+            For Each odbcDriverKeyValue In odbcDrivers
                 ' This is a case-insensitive substring match, so "SQL Server" lists every driver
                 ' whose name contains it. If the engine index is outside 0 to 5, sDbEngine stays
                 ' empty and every driver is listed.
@@ -205,6 +203,13 @@ Partial Friend Class frmPreferences
         End Select
 
     End Sub
+
+    ' The installed ODBC drivers: the sections of unixODBC's odbcinst.ini (in $ODBCSYSINI, or /etc)
+    Private Shared Function OdbcDriverNames() As String()
+        Dim sFile As String = Path.Combine(If(Environment.GetEnvironmentVariable("ODBCSYSINI"), "/etc"), "odbcinst.ini")
+        If Not File.Exists(sFile) Then Return New String() {}
+        Return File.ReadAllLines(sFile).Where(Function(s) s.StartsWith("[")).Select(Function(s) s.Trim().Trim("["c, "]"c)).ToArray()
+    End Function
 
     ''' <summary>
     ''' One handler serves the whole button array. The matching index selects the text box,
@@ -513,7 +518,7 @@ Partial Friend Class frmPreferences
                     MsgBox("There was an error when trying to restore the task database, which may be incomplete or unusable.", , "Mascot Daemon")
                 End If
                 ' In both branches this insert runs whether or not PopulateTables succeeded.
-                modGlobal.SimpleSQLExecute(myCommand, String.Format("insert into Mascot_Daemon_DB_ver(sVersion) values ('{0}')", "2.5.0.9"))
+                modGlobal.SimpleSQLExecute(myCommand, String.Format("insert into Mascot_Daemon_DB_ver(sVersion) values ('{0}')", MascotDataAccess.MascotDBConnection.CurrentDBVersion))
             End Using
         Else
             Using myConnection As OdbcConnection = New OdbcConnection(strADOConnect)
@@ -537,7 +542,7 @@ Partial Friend Class frmPreferences
                 If Not PopulateTables(myCommand, bAddNoBackslashEscapes, sFileName) Then
                     MsgBox("There was an error when trying to restore the task database, which may be incomplete or unusable.", , "Mascot Daemon")
                 End If
-                modGlobal.SimpleSQLExecute(myCommand, String.Format("insert into Mascot_Daemon_DB_ver(sVersion) values ('{0}')", "2.5.0.9"))
+                modGlobal.SimpleSQLExecute(myCommand, String.Format("insert into Mascot_Daemon_DB_ver(sVersion) values ('{0}')", MascotDataAccess.MascotDBConnection.CurrentDBVersion))
             End Using
         End If
 

@@ -29,16 +29,16 @@ Partial Friend Class frmPreferences
 
         ' Case-insensitive, so backup table names match the database's table names whatever their
         ' case.
+        ' Each backup table is looked for in the database, as Mono's ODBC has no schema collections.
         Dim existingTables As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        Try
-            Dim schemaTables As DataTable = command.Connection.GetSchema("Tables")
-            For Each schemaRow As DataRow In schemaTables.Rows
-                existingTables.Add(schemaRow("TABLE_NAME").ToString())
-            Next
-        Catch exp As Exception
-            MsgBox(exp.Message, vbOKOnly, "Mascot Daemon")
-            Return False
-        End Try
+        For Each dt As DataTable In ds.Tables
+            Try
+                command.CommandText = "SELECT * FROM " & dt.TableName & " where 1=2"
+                command.ExecuteNonQuery()
+                existingTables.Add(dt.TableName)
+            Catch exp As Exception
+            End Try
+        Next
 
         For Each dt As DataTable In ds.Tables
             ' The version table is skipped, so it keeps the database's own version rather than the

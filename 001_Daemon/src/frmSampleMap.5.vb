@@ -429,9 +429,9 @@ Partial Friend Class frmSampleMap
             dt.Columns.Add(dc)
         Next
 
-        ' The None filter counts every column, so the buffer matches the table width; it is reused
-        ' for each row.
-        Dim tableRow(searchDGV.Columns.GetColumnCount(DataGridViewElementStates.None) - 1) As Object
+        ' One slot per grid column, so the buffer matches the table width; it is reused for each
+        ' row. (Mono's GetColumnCount(None) counts no columns.)
+        Dim tableRow(searchDGV.Columns.Count - 1) As Object
         For Each DGVrow As DataGridViewRow In searchDGV.Rows
             For j As Integer = 0 To DGVrow.Cells.Count - 1
                 tableRow(j) = DGVrow.Cells(j).Value

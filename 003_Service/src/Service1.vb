@@ -236,7 +236,7 @@ Public Class Service1
                                                     System.Runtime.Remoting.WellKnownObjectMode.Singleton)
 
         Catch
-            Utilities.g_Log.AddEvent(2, 0, "", "", "(MDS1106) Failed to register Mascot Daemon Service for IPC")
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, "", "", "(MDS1106) Failed to register Mascot Daemon Service for IPC")
         End Try
 
         myUserName = Environment.UserName
@@ -244,7 +244,7 @@ Public Class Service1
         Utilities.GetLocalName(DirSepChar & DirSepChar & myComputerName)
 
         'section class for retrieving key preferences
-        Using pref As New PreferenceStore(PreferenceStore.eArea.eAreaRegistry, "Preferences", False)
+        Using pref As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", False)
             Dim vntTemp As Object
             vntTemp = pref.GetValue("TaskCheckInterval")
             If vntTemp IsNot Nothing Then
@@ -295,7 +295,7 @@ Public Class Service1
         End If
 
         strResponse = "----------------------------------------------------- Mascot Daemon engine Shut Down -----------------------------------------------------"
-        g_Log.AddEvent(0, 0, " ", " ", strResponse)
+        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, 0, " ", " ", strResponse)
         g_Log.Close()
 
     End Sub
@@ -321,7 +321,7 @@ Public Class Service1
             Else
                 strMsg = $"Task database requires updating. Cannot continue. Database version reported is {db_version}"
             End If
-            g_Log.AddEvent(2, 0, " ", " ", $"(MDS1172) {strMsg}", True)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", $"(MDS1172) {strMsg}", True)
             StopService()
             Exit Sub
         End If
@@ -354,13 +354,13 @@ ReportLoadError:
             strMsg = "Cannot retrieve data from current task database. Modify the connection settings or create a new database. " _
                     & "Error number " & Hex(iError) & strError
         End If
-        g_Log.AddEvent(2, 0, " ", " ", "(MDS1173) " & strMsg, True)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1173) " & strMsg, True)
         StopService()
         Exit Sub
 
 InitError:
         strMsg = "(MDS1000) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(2, 0, " ", " ", strMsg, True)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", strMsg, True)
         StopService()
         Exit Sub
 
@@ -406,7 +406,7 @@ InitError:
                                     End Try
                                     If Not IO.Directory.Exists(peak_cache_folder) Then
                                         row.task_status = "cancelled"
-                                        g_Log.AddEvent(2, lTaskID, strTaskLabel, " ", "(MDS1174) Unable to create peak list cache folder " & peak_cache_folder)
+                                        g_Log.AddEvent(MascotLog.eEventLevel.eError, lTaskID, strTaskLabel, " ", "(MDS1174) Unable to create peak list cache folder " & peak_cache_folder)
                                     End If
                                 End If
                             End If
@@ -422,7 +422,7 @@ InitError:
                                     newj.StopTimer()
                                 End If
                                 If strTaskStatus = "running" Then
-                                    g_Log.AddEvent(0, lTaskID, strTaskLabel, " ", "Resuming running task")
+                                    g_Log.AddEvent(MascotLog.eEventLevel.eInformation, lTaskID, strTaskLabel, " ", "Resuming running task")
 
                                 End If
                                 newj.follow_up = GetFieldOrDefault(row.follow_up, CType(0, Short))
@@ -488,7 +488,7 @@ InitError:
 
         Catch ex As Exception
             strMsg = "(MDS1007) " & ex.Message
-            g_Log.AddEvent(2, 0, " ", " ", strMsg)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", strMsg)
         End Try
 
     End Sub
@@ -528,7 +528,7 @@ InitError:
                                 For Each j In colJobs
                                     If j.uID = row.task_UID.Value And j.task_label = row.task_label Then
                                         If j.Job_searching Or j.Job_processing Or j.Job_quanting Or j.Job_import_generic Then
-                                            g_Log.AddEvent(0, j.uID, j.task_label, " ", "Pause pending")
+                                            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, j.uID, j.task_label, " ", "Pause pending")
                                             j.PleasePause = True
                                             row.action_request = Nothing
                                             row.action_response = "Pending"
@@ -596,7 +596,7 @@ InitError:
 
             Else
                 s = "(MDS1003) " & ex.Message
-                g_Log.AddEvent(2, 0, " ", " ", s, True)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", s, True)
 
             End If
 
@@ -703,7 +703,7 @@ InitError:
                         Case Else
                             ' too many filters to check for individually...
 
-                            Using pref As New PreferenceStore(PreferenceStore.eArea.eAreaRegistry, "Preferences", False)
+                            Using pref As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", False)
                                 strPath = pref.GetValue(strFilter)
 
                                 If IsNothing(strPath) Then
@@ -824,7 +824,7 @@ InitError:
                     j.post_task_command = GetFieldOrDefault(.post_task_command, "")
                     j.post_task_wait = GetFieldOrDefault(.post_task_wait, False)
                     j.post_task_halt = GetFieldOrDefault(.post_task_halt, False)
-                    g_Log.AddEvent(0, .task_UID.Value, .task_label, " ", "Starting new task")
+                    g_Log.AddEvent(MascotLog.eEventLevel.eInformation, .task_UID.Value, .task_label, " ", "Starting new task")
 
                     RunNewTask_result = True
                 End With
@@ -832,7 +832,7 @@ InitError:
             End Using
         Catch ex As Exception
             s = "(MDS1004) " & ex.Message
-            g_Log.AddEvent(2, 0, " ", " ", s)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", s)
 
             task.action_request = Nothing
             task.action_response = strError

@@ -76,7 +76,7 @@ Friend Class clsDistillerJob
         Exit Function
 
 InitialiseDistiller_error:
-        g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1113) " & Err.Description, t_CurrentResult)
+        g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1113) " & Err.Description, t_CurrentResult)
         InitialiseDistiller = False
 
     End Function
@@ -110,10 +110,10 @@ InitialiseDistiller_error:
             filters = Split(filter_options, ",")
 
             If Not IsArray(filters) Then
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1087) Mascot Distiller import filter options missing", t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1087) Mascot Distiller import filter options missing", t_CurrentResult)
                 Exit Function
             ElseIf UBound(filters) < 12 Then
-                g_Log.AddEvent(mdroWarning, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date", t_CurrentResult)
+                g_Log.AddEvent(eWarning, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date", t_CurrentResult)
                 Exit Function
             End If
 
@@ -185,7 +185,7 @@ InitialiseDistiller_error:
             CreateNewDistillerEntries = 1
 
         Catch ex As Exception
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1088) " & ex.Message, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1088) " & ex.Message, t_CurrentResult)
         End Try
 
     End Function
@@ -222,10 +222,10 @@ InitialiseDistiller_error:
             filters = Split(filter_options, ",")
 
             If Not IsArray(filters) Then
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1115) Mascot Distiller import filter options missing", t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1115) Mascot Distiller import filter options missing", t_CurrentResult)
                 Exit Function
             ElseIf UBound(filters) < 12 Then
-                g_Log.AddEvent(mdroWarning, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date", t_CurrentResult)
+                g_Log.AddEvent(eWarning, uID, task_label, my_data_file, "Mascot Distiller import filter options are out of date", t_CurrentResult)
                 Exit Function
             ElseIf UBound(filters) < 15 Then
                 ReDim Preserve filters(15)
@@ -241,7 +241,7 @@ InitialiseDistiller_error:
                 Try
                     objDSC.Session = objAM
                 Catch ex2 As Exception
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1089) " & ex2.Message, t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1089) " & ex2.Message, t_CurrentResult)
                 End Try
             End If
 
@@ -261,7 +261,7 @@ InitialiseDistiller_error:
                 Try
                     objDistiller.Session = objAM
                 Catch ex2 As Exception
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1090) " & ex2.Message, t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1090) " & ex2.Message, t_CurrentResult)
                 End Try
             End If
 
@@ -483,7 +483,7 @@ InitialiseDistiller_error:
 
             If System.IO.File.Exists(MungFilePath(my_data_path, Extension)) Then
                 sWork = "Output file already exists (" & MungFilePath(my_data_path, Extension) & ") and will be over-written"
-                g_Log.AddEvent(mdroWarning, uID, task_label, my_data_file, sWork, t_CurrentResult)
+                g_Log.AddEvent(eWarning, uID, task_label, my_data_file, sWork, t_CurrentResult)
                 System.IO.File.Delete(MungFilePath(my_data_path, Extension))
             End If
 
@@ -497,13 +497,13 @@ InitialiseDistiller_error:
                 If ex.Message = "This data source does not require any additional parameters." Then
                     objDSC.Open(CInt(filters(1)), my_data_path, FirstDistillerSample, Reflection.Missing.Value)
                 Else
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1183) " & ex.Message, t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1183) " & ex.Message, t_CurrentResult)
                     Exit Function
                 End If
 
             End Try
 
-            g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, "Begin Mascot Distiller processing", t_CurrentResult)
+            g_Log.AddEvent(eInformation, uID, task_label, my_data_file, "Begin Mascot Distiller processing", t_CurrentResult)
 
             ' process whole file by default
             lFirstScan = objDSC.Scans(1).Id
@@ -549,7 +549,7 @@ InitialiseDistiller_error:
                     ' The range must be in order and lie within the file's first and last scan
                     ' Ids.
                     If lFirstScan > lLastScan Or lFirstScan < objDSC.Scans(1).Id Or lLastScan > objDSC.Scans(objDSC.Scans.Count).Id Then
-                        g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1117) Invalid scan range: " & lFirstScan & " to " & lLastScan, t_CurrentResult)
+                        g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1117) Invalid scan range: " & lFirstScan & " to " & lLastScan, t_CurrentResult)
                         Exit Function
                     End If
                 End If
@@ -572,7 +572,7 @@ InitialiseDistiller_error:
         Catch ex As Exception
             Dim sErrMsg As String = "(MDS1064) " & ex.Message
 
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
 
         End Try
 
@@ -610,7 +610,7 @@ InitialiseDistiller_error:
             If PleasePause Then
                 objPklCol.CancelProcessing()
                 DestroyDistillerObjects()
-                g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, "Mascot Distiller processing cancelled", t_CurrentResult)
+                g_Log.AddEvent(eInformation, uID, task_label, my_data_file, "Mascot Distiller processing cancelled", t_CurrentResult)
                 PleasePause = False
                 PauseTask()
                 my_job_processing = False
@@ -644,7 +644,7 @@ InitialiseDistiller_error:
 
                             If System.IO.File.Exists(rover_path) Then
                                 sErrMsg = "Distiller project file already exists (" & rover_path & ") and will be over-written"
-                                g_Log.AddEvent(mdroWarning, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                                g_Log.AddEvent(eWarning, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                                 System.IO.File.Delete(rover_path)
                             End If
 
@@ -652,7 +652,7 @@ InitialiseDistiller_error:
                             Try
                                 mdro_pjmgr.Session = objAM
                             Catch ex2 As Exception
-                                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1091) " & ex2.Message, t_CurrentResult)
+                                g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1091) " & ex2.Message, t_CurrentResult)
                             End Try
 
                             rover_project = mdro_pjmgr.Create(rover_path, _
@@ -679,11 +679,11 @@ InitialiseDistiller_error:
                                 mdro_pjmgr = Nothing
 
                                 sErrMsg = "Created Mascot Distiller project file " & rover_path
-                                g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                                g_Log.AddEvent(eInformation, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                             Else
                                 sErrMsg = Err.Number & " " & Err.Description & " when trying to create Mascot Distiller project file " & rover_path
 
-                                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1119) " & sErrMsg, t_CurrentResult)
+                                g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1119) " & sErrMsg, t_CurrentResult)
 
                             End If
                         End If
@@ -719,13 +719,13 @@ InitialiseDistiller_error:
                     objPklCol.GetLastError()
                     ' The return value of GetLastError is not used; the message comes from the Err
                     ' object.
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1120) mdroProcessingStatusError " & Err.Number & ": " & Err.Description, t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1120) mdroProcessingStatusError " & Err.Number & ": " & Err.Description, t_CurrentResult)
                 ElseIf objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusCancelled Then
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1121) mdroProcessingStatusCancelled", t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1121) mdroProcessingStatusCancelled", t_CurrentResult)
                 ElseIf objPklCol.Status = mdroProcessingStatus_e.mdroProcessingStatusUnknown Then
                     'Cancel task
                     objPklCol.CancelProcessing()
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1122) mdroProcessingStatusUnknown", t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1122) mdroProcessingStatusUnknown", t_CurrentResult)
                 End If
 
                 ' objPklFmtOpts is reused for every later sample, so only the first sample's
@@ -749,7 +749,7 @@ InitialiseDistiller_error:
                         If ex.Message = "This data source does not require any additional parameters." Then
                             objDSC.Open(CInt(filters(1)), my_data_path, CurrentDistillerSample, Reflection.Missing.Value)
                         Else
-                            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1184) " & ex.Message, t_CurrentResult)
+                            g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1184) " & ex.Message, t_CurrentResult)
                         End If
                     End Try
 
@@ -758,7 +758,7 @@ InitialiseDistiller_error:
 
                 Else
                     'complete
-                    g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, "End Mascot Distiller processing", t_CurrentResult)
+                    g_Log.AddEvent(eInformation, uID, task_label, my_data_file, "End Mascot Distiller processing", t_CurrentResult)
                     my_job_processing = False
                     DestroyDistillerObjects()
 
@@ -786,7 +786,7 @@ InitialiseDistiller_error:
                                 End If
 
                             Else
-                                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1123) Empty MGF from Mascot Distiller (check parameters)", t_CurrentResult)
+                                g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1123) Empty MGF from Mascot Distiller (check parameters)", t_CurrentResult)
                                 t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
                                 If Not TryToUpdateRow(file_table, t_CurrentFile) Then
                                     ServiceDistiller = AbandonDistiller()
@@ -798,7 +798,7 @@ InitialiseDistiller_error:
                                 Me.next_class_action = Date.FromOADate(DateAndTime.Now.ToOADate + no_data_delay / 3600 / 24)
                             End If
                         Else
-                            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1124) No data from Mascot Distiller (check parameters)", t_CurrentResult)
+                            g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1124) No data from Mascot Distiller (check parameters)", t_CurrentResult)
                             t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
                             If Not TryToUpdateRow(file_table, t_CurrentFile) Then
                                 ServiceDistiller = AbandonDistiller()
@@ -835,7 +835,7 @@ InitialiseDistiller_error:
             ' Capture the error number before further calls can reset Err.
             lErrNumber = Err.Number
 
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
             objPklCol.CancelProcessing()
             DestroyDistillerObjects()
             my_job_processing = False
@@ -895,7 +895,7 @@ InitialiseDistiller_error:
         On Error Resume Next
         'database error - try to kill the task
         objPklCol.CancelProcessing()
-        g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, "Pausing Mascot Distiller task because of a task database problem", t_CurrentResult)
+        g_Log.AddEvent(eInformation, uID, task_label, my_data_file, "Pausing Mascot Distiller task because of a task database problem", t_CurrentResult)
         PleasePause = False
         PauseTask()
         my_job_processing = False
@@ -915,7 +915,7 @@ InitialiseDistiller_error:
                 m_QuantProc.Close()
 
             Catch ex As Exception
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, String.Format("(MDS1092) Exception on Close Quant Handle: {0}", ex.Message), t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, String.Format("(MDS1092) Exception on Close Quant Handle: {0}", ex.Message), t_CurrentResult)
             End Try
 
         End If
@@ -948,7 +948,7 @@ InitialiseDistiller_error:
             If System.IO.File.Exists(rover_path) = False Then
 
                 sErrMsg = "(MDS1125) Mascot Distiller project file not found: " & rover_path
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 Exit Try
 
             End If
@@ -998,7 +998,7 @@ InitialiseDistiller_error:
                              " -loglevel 7" & _
                              auth_options
 
-                g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, "Begin Mascot Distiller quantitation", t_CurrentResult)
+                g_Log.AddEvent(eInformation, uID, task_label, my_data_file, "Begin Mascot Distiller quantitation", t_CurrentResult)
                 just_import = False
             End If
 
@@ -1013,7 +1013,7 @@ InitialiseDistiller_error:
                 m_QuantProc = System.Diagnostics.Process.Start(pinfo)
             Catch ex As Exception
                 sErrMsg = "(MDS1093) Exception executing Distiller for quantitation : " & ex.Message
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 Exit Try
             End Try
 
@@ -1021,7 +1021,7 @@ InitialiseDistiller_error:
             If m_QuantProc Is Nothing Then
 
                 sErrMsg = "(MDS1094) Failed to execute Distiller using command line: " & local_command_line
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 Exit Try
 
             End If
@@ -1035,7 +1035,7 @@ InitialiseDistiller_error:
 
         Catch ex As Exception
             sErrMsg = "(MDS1082) " & ex.Message
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
 
         End Try
 
@@ -1063,7 +1063,7 @@ InitialiseDistiller_error:
                 CloseQuantHandles()
 
                 If just_import = False Then
-                    g_Log.AddEvent(mdroWarning, uID, task_label, my_data_file, "Mascot Distiller quantitation still in progress", t_CurrentResult)
+                    g_Log.AddEvent(eWarning, uID, task_label, my_data_file, "Mascot Distiller quantitation still in progress", t_CurrentResult)
                 End If
                 PleasePause = False
                 PauseTask()
@@ -1081,7 +1081,7 @@ InitialiseDistiller_error:
 
                 If Not just_import Then
                     ' Done - log that...
-                    g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, "End Mascot Distiller quantitation", t_CurrentResult)
+                    g_Log.AddEvent(eInformation, uID, task_label, my_data_file, "End Mascot Distiller quantitation", t_CurrentResult)
 
                     ' Export data if we want...
                     If insight_integration > 0 Then
@@ -1101,7 +1101,7 @@ InitialiseDistiller_error:
                         End Using
 
 
-                        g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1127) Mascot Distiller search import error: " & sErrMsg, t_CurrentResult)
+                        g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1127) Mascot Distiller search import error: " & sErrMsg, t_CurrentResult)
                     End If
 
                 Else
@@ -1111,7 +1111,7 @@ InitialiseDistiller_error:
                             sErrMsg = reader.ReadLine
                         End Using
 
-                        g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1128) Mascot Distiller quantitation error: " & sErrMsg, t_CurrentResult)
+                        g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1128) Mascot Distiller quantitation error: " & sErrMsg, t_CurrentResult)
                     End If
                 End If
 
@@ -1119,7 +1119,7 @@ InitialiseDistiller_error:
                 ' Just in case...
                 '
                 If sErrMsg = "" Then
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1129) Mascot Distiller exited with code " & m_QuantProc.ExitCode & " but no error message.", t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1129) Mascot Distiller exited with code " & m_QuantProc.ExitCode & " but no error message.", t_CurrentResult)
                 End If
 
             End If
@@ -1129,7 +1129,7 @@ InitialiseDistiller_error:
 
         Catch ex As Exception
             sErrMsg = "(MDS1083) " & ex.Message
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
             my_job_quanting = False
             CloseQuantHandles()
             Exit Function
@@ -1173,7 +1173,7 @@ InitialiseDistiller_error:
         If System.IO.File.Exists(Me.rover_path) = False Then
 
             sErrMsg = "(MDS1130) Mascot Distiller project file not found: " & Me.rover_path
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
             Exit Sub
 
         End If
@@ -1220,7 +1220,7 @@ InitialiseDistiller_error:
 
         Catch ex As Exception
             sErrMsg = "(MDS1095) Exception trying to export Distiller quantitation results: " & ex.Message
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
             Exit Sub
 
         End Try
@@ -1230,11 +1230,11 @@ InitialiseDistiller_error:
             ' We failed - exit
             sErrMsg = "(MDS1096) Failed to export Distiller quantitation results. See " & _
                       Me.rover_path & ".export.err for details."
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
 
         Else
             ' Presume we suceeded...
-            g_Log.AddEvent(mdroInformation, uID, task_label, my_data_file, "Mascot Distiller quantitation results exported to XML", t_CurrentResult)
+            g_Log.AddEvent(eInformation, uID, task_label, my_data_file, "Mascot Distiller quantitation results exported to XML", t_CurrentResult)
 
         End If
 
@@ -1263,7 +1263,7 @@ InitialiseDistiller_error:
             If System.IO.File.Exists(Me.rover_path) = False Then
 
                 sErrMsg = "(MDS1136) Mascot Distiller project file not found: " & Me.rover_path
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 Exit Try
 
             End If
@@ -1271,7 +1271,7 @@ InitialiseDistiller_error:
             Try
                 mdro_pjmgr.Session = objAM
             Catch ex2 As Exception
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, "(MDS1099) " & ex2.Message, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1099) " & ex2.Message, t_CurrentResult)
             End Try
 
             rover_project = mdro_pjmgr.Open(Me.rover_path, _
@@ -1279,7 +1279,7 @@ InitialiseDistiller_error:
             If Not Err.Number = 0 Then
                 sErrMsg = "(MDS1137) " & Err.Number & " " & Err.Description & " when trying to open Mascot Distiller project file " & Me.rover_path
 
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 Err.Clear()
                 Exit Try
             End If
@@ -1288,7 +1288,7 @@ InitialiseDistiller_error:
             If rover_project.ControllerId <> mdroProjectCtlrId_e.mdroProjectCtlrIdDaemon Then
 
                 sErrMsg = "(MDS1138) Mascot Daemon is not the owner of Mascot Distiller project file " & Me.rover_path
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 Exit Try
 
             End If
@@ -1341,7 +1341,7 @@ InitialiseDistiller_error:
             If Not Err.Number = 0 Then
                 sErrMsg = "(MDS1139) " & Err.Number & " " & Err.Description & " when trying to add status to Mascot Distiller project file " & Me.rover_path
 
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 Exit Try
             End If
 
@@ -1350,11 +1350,11 @@ InitialiseDistiller_error:
 
                 If Not Err.Number = 0 Then
                     sErrMsg = "(MDS1140) " & Err.Number & " " & Err.Description & " when trying to save Mascot Distiller project file " & Me.rover_path
-                    g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                    g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
                 End If
             Catch ex As Exception
                 sErrMsg = "(MDS1180) " & ex.Message & " when trying to save Mascot Distiller project file " & Me.rover_path
-                g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+                g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
             End Try
 
 
@@ -1366,7 +1366,7 @@ InitialiseDistiller_error:
 
         Catch ex As Exception
             sErrMsg = "(MDS1077) " & ex.Message
-            g_Log.AddEvent(mdroError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
+            g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
 
         End Try
 

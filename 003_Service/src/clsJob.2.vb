@@ -8,14 +8,6 @@ Partial Class clsJob
 #Region "Member declarations"
 
     'handle multiple Mascot instances
-    ''' <summary>
-    ''' Every form part starts with "--" and this boundary. A field value that contains the boundary
-    ''' text would split the form.
-    ''' </summary>
-    Protected Const strBoundary As String = _
-        "---------------------------gc0p4Jq49782jU35Frq980"
-    Protected Const strContent As String = _
-        "Content-Disposition: form-data; name="
 #End Region
 
 #Region "Housekeeping"
@@ -63,7 +55,7 @@ Partial Class clsJob
             'go make the form that's going to be posted for a new search ..
             MakeUpload()
         Else
-            g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, " ", _
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", _
                 "(MDS1146) Parameter set (" & parameter_set & ") not found", False)
             PauseTask()
             Return False
@@ -86,7 +78,7 @@ Partial Class clsJob
         ' This check runs after MakeUpload because SEARCH is read from the parameters MakeUpload
         ' has just loaded.
         If merge_data_files And UCase$(GetSearchParameterValue("SEARCH", "")) <> "MIS" Then
-            g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, " ", _
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", _
                 "(MDS1147) Data files can only be merged for MS/MS search", False)
             PauseTask()
             Return False
@@ -96,7 +88,7 @@ Partial Class clsJob
 
         If import_filter <> "" And import_filter <> "--- None ---" And import_filter <> "Mascot Distiller" Then
             Dim moPrefs As PreferenceStore
-            moPrefs = New PreferenceStore(PreferenceStore.eArea.ePreferences, "Preferences", False)
+            moPrefs = New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", False)
 
             Try
                 import_filter_path = moPrefs.GetValue(import_filter)
@@ -115,7 +107,7 @@ Partial Class clsJob
         Return True
         Catch
         Dim Msg As String = "(MDS1014) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, " ", Msg, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", Msg, False)
         End Try
     End Function
 #End Region
@@ -321,12 +313,11 @@ Partial Class clsJob
                                         sbMime.Append(MIME_NEWLINE)
                                         ' Numeric fields are written with the invariant culture,
                                         ' so a Single always uses "." as its decimal separator
-                                        ' whatever the service locale. Int and Date fields are
-                                        ' both written through Integer.
+                                        ' whatever the service locale.
                                         Select Case .Field(strTag).Type
-                                            Case eDaemonDataFieldType.enumTypeInt, eDaemonDataFieldType.enumTypeDate
+                                            Case eDaemonDataFieldType.eInteger
                                                 sbMime.Append(CType(strValue, Integer).ToString(System.Globalization.CultureInfo.InvariantCulture))
-                                            Case eDaemonDataFieldType.enumTypeSingle
+                                            Case eDaemonDataFieldType.eSingle
                                                 sbMime.Append(CType(strValue, Single).ToString(System.Globalization.CultureInfo.InvariantCulture))
                                             Case Else
                                                 sbMime.Append(strValue)
@@ -349,7 +340,7 @@ Partial Class clsJob
             strMimeProto = sbMime.ToString
         Catch e As Exception
             Dim Msg As String = "(MDS1015) " & e.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, " ", Msg, False)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", Msg, False)
         End Try
     End Sub
 #End Region
@@ -417,12 +408,12 @@ Partial Class clsJob
 
         Select Case LCase(param_name)
             Case "problem"
-                g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, my_data_file, _
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, _
                 "(MDS1148) " & task_value, t_CurrentResult)
             Case "unknown_id"
                 'this means that we didn't get given a task ID, or another instance of Mascot
                 'has deleted us.
-                g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, my_data_file, _
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, _
                     "(MDS1149) Invalid task ID", t_CurrentResult)
                 ' The Distiller status is updated only for Distiller imports whose rover file
                 ' exists.
@@ -435,7 +426,7 @@ Partial Class clsJob
                 ' 0.16666666666666666 day is 4 / 24, i.e. 4 hours since submission. Past that, a
                 ' task still at id_assigned is retried rather than waited on.
                 If Date.FromOADate(Now.ToOADate() - CType(t_CurrentResult.submitted, Date).ToOADate()) > Date.FromOADate(0.16666666666666666) Then '4 hours
-                    g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, my_data_file, _
+                    g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, _
                         "(MDS1150) Failed to reach queued or running status after 4 hours", t_CurrentResult)
                     If File.Exists(rover_path) And import_filter = "Mascot Distiller" Then
                         StatusInfo.StatusMsg = "Failed to reach queued or running status after 4 hours"
@@ -483,24 +474,24 @@ Partial Class clsJob
                     End If
                 End If
 
-                g_Log.AddEvent(MascotLog.eEventLevel.level_info, uID, task_label, my_data_file, _
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, _
                     "Search completed", t_CurrentResult)
                 FollowUp(0)
             Case "error"
-                g_Log.AddEvent(MascotLog.eEventLevel.level_error, uID, task_label, my_data_file, _
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, _
                     "Search failed", t_CurrentResult)
                 ' task_value is the server's error code. A non-numeric code raises an error that
                 ' ends in the MDS1016 entry below.
                 FollowUp(CType(task_value, Int16))
             Case "searchcontrol-error"
-                g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, my_data_file, _
+                g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, _
                     "(MDS1151) Error return from ms-searchcontrol.exe: " & task_value, t_CurrentResult)
         End Select
 
         Exit Sub
 SearchRunning_Error:
         Dim Msg As String = "(MDS1016) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.level_warning, uID, task_label, my_data_file, Msg, t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, Msg, t_CurrentResult)
         ' Resume clears the error state before the routine leaves.
         Resume SearchRunning_Exit
 SearchRunning_Exit:

@@ -39,7 +39,7 @@ Partial Class clsJob
         If Not GetHttpDocWithLogin(task_mascot_url, header, tempstring) Then
             'This is the case when daemon is catching statu between package serialisation
             tempstring = "(MDS1185) Possible timeout waiting for result summary. Will try again in 1 hour."
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.EVENT_WARNING, Me.uID, Me.task_label, Me.my_data_file, tempstring, Me.t_CurrentResult)
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, Me.uID, Me.task_label, Me.my_data_file, tempstring, Me.t_CurrentResult)
             Return bSuccess
         End If
 
@@ -105,7 +105,7 @@ Partial Class clsJob
                 'of the search (Either by the user or the monitor nt service).First case will fail but
                 'the daemon is robust enought top catch a new Mascot server at any time (with the same IP).
                 tempstring = "(MDS1179) Possible timeout waiting for result summary. Will try again in 1 hour."
-                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_WARNING, uID, task_label, my_data_file, tempstring, t_CurrentResult)
+                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, tempstring, t_CurrentResult)
                 Return bSuccess
             End If
 
@@ -181,7 +181,7 @@ Partial Class clsJob
 
 ParseResult_Error:
 
-        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, uID, task_label, my_data_file, _
+        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, _
             "(MDS1152) Failed to parse response from ms-searchcontrol.exe: last 250 characters are in result description field", t_CurrentResult)
 
         strFileName = " "
@@ -199,7 +199,7 @@ ParseResult_Error:
 ParseResult_Fail:
 
         tempstring = "(MDS1018) " & Err.Number & ": " & Err.Description
-        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, uID, task_label, my_data_file, tempstring, t_CurrentResult)
+        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, tempstring, t_CurrentResult)
 
         Return True
 
@@ -243,7 +243,7 @@ ParseResult_Fail:
 
         Catch ex As System.Exception
             tempstring = "(MDS1189) " & Err.Number & ": " & Err.Description
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, uID, task_label, my_data_file, tempstring, t_CurrentResult)
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, tempstring, t_CurrentResult)
         End Try
 
     End Sub
@@ -267,7 +267,7 @@ ParseResult_Fail:
             ' passed in.
             export_path = httpObj.SendRequestMime(MungFilePath(my_data_path, "export"), response, resfile)
 
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_INFO, uID, task_label, my_data_file, _
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, _
                              "Exported search results to " & export_path, t_CurrentResult)
 
         Catch exception
@@ -277,7 +277,7 @@ ParseResult_Fail:
                 response = exception.Message
             End If
 
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, uID, task_label, my_data_file, _
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, _
               "(MDS1181) Export of search results failed: " & response, t_CurrentResult)
 
         End Try
@@ -316,7 +316,7 @@ ParseResult_Fail:
             End If
 
             'Logging event
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_INFO, uID, task_label, " ", "Task completed", False)
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, " ", "Task completed", False)
 
             If sessionID <> "" And MascotSecurityEnabled = True Then
                 bResult = Utilities.GetHttpDocWrapper(task_mascot_url & "login.pl?display=nothing&onerrdisplay=nothing&action=logout&sessionID=" & sessionID, True, tempstring, "Mascot Daemon Engine")
@@ -328,7 +328,7 @@ ParseResult_Fail:
 
         Catch ex As System.Exception
             tempstring = "(MDS1020) " & Err.Number & ": " & Err.Description
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, uID, task_label, " ", tempstring, False)
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", tempstring, False)
         End Try
 
         ' request exclusive access
@@ -390,7 +390,7 @@ ParseResult_Fail:
 ' ignored.
 RetrySearch_Error:
         tempstring = "(MDS1021) " & Err.Number & ": " & Err.Description
-        MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, Me.uID, Me.task_label, Me.my_data_file, tempstring, Me.t_CurrentResult)
+        MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, Me.uID, Me.task_label, Me.my_data_file, tempstring, Me.t_CurrentResult)
 
         Resume RetrySearch_Recover
 
@@ -423,11 +423,11 @@ RetrySearch_Recover:
                 daemonTaskTable.SetTaskStatus(uID, "paused", Nothing, "OK")
             End Using
 
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_INFO, uID, task_label, " ", "Task paused", t_CurrentResult)
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, " ", "Task paused", t_CurrentResult)
 
         Catch ex As System.Exception
             tempstring = "(MDS1022) : " & ex.Message
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, uID, task_label, " ", tempstring, False)
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", tempstring, False)
 
         End Try
 
@@ -448,7 +448,7 @@ RetrySearch_Recover:
             daemonTaskTable.SetTaskStatus(uID, "running", Nothing, "OK")
         End Using
 
-        MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_INFO, uID, task_label, " ", "Task resumed by user", False)
+        MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, " ", "Task resumed by user", False)
 
         ' StartTimer runs only if the database status write and the log entry succeed. Otherwise
         ' the error handler exits with the timer still stopped.
@@ -459,7 +459,7 @@ RetrySearch_Recover:
 ResumeTask_Error:
 
         tempstring = "(MDS1023) " & Err.Number & ": " & Err.Description
-        MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, Me.uID, Me.task_label, " ", tempstring, False)
+        MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, Me.uID, Me.task_label, " ", tempstring, False)
 
     End Sub
 
@@ -484,7 +484,7 @@ ResumeTask_Error:
                 daemonTaskTable.SetTaskStatus(uID, "cancelled", Nothing, "OK")
             End Using
 
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_INFO, uID, task_label, " ", _
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, " ", _
                 "Task cancelled by user", False)
 
             If sessionID <> "" And MascotSecurityEnabled = True Then
@@ -500,7 +500,7 @@ ResumeTask_Error:
 
         Catch ex As System.Exception
             tempstring = "(MDS1024) " & Err.Number & ": " & Err.Description
-            MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.EVENT_ERROR, Me.uID, Me.task_label, " ", tempstring, False)
+            MascotLib.Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, Me.uID, Me.task_label, " ", tempstring, False)
         End Try
 
     End Sub

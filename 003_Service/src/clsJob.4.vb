@@ -35,7 +35,7 @@ Partial Friend Class clsJob
         ' Returns before any result handling, so the file row's next_action and task id are left
         ' unchanged for the retry.
         If ErrorCode = 51 Then
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, uID, task_label, my_data_file, "Server reports too many searches running, trying once more", t_CurrentResult)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "Server reports too many searches running, trying once more", t_CurrentResult)
             If File.Exists(rover_path) And import_filter = "Mascot Distiller" Then
                 StatusInfo.StatusMsg = "Too many searches running"
                 StatusInfo.ErrorCode = 51
@@ -139,7 +139,7 @@ Partial Friend Class clsJob
                 ' stays 0 and processing continues after the log entry.
                 sig_score = 10 * (Math.Log(fu_score) - Math.Log(20)) / Math.Log(10)
             Else
-                g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1153) Invalid probability criterion for follow-up", t_CurrentResult)
+                g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1153) Invalid probability criterion for follow-up", t_CurrentResult)
             End If
         End If
 
@@ -248,12 +248,12 @@ Partial Friend Class clsJob
                 ' fu_task must look like "<number> <name>", with a leading digit and a space; "---
                 ' None ---" means no task chosen.
                 If fu_task = "--- None ---" Or Not fu_task Like "#* *" Then
-                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1154) Follow-up task not specified", t_CurrentResult)
+                    g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1154) Follow-up task not specified", t_CurrentResult)
                 Else
                     lines = Split(fu_task, " ")
                     ' The leading number is the follow-up task's UID.
                     If CInt(lines(0)) < 1 Then
-                        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1155) Follow-up task (" & fu_task & ") does not exist", t_CurrentResult)
+                        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1155) Follow-up task (" & fu_task & ") does not exist", t_CurrentResult)
                     Else
 
                         Using MyConnection As New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
@@ -303,7 +303,7 @@ Partial Friend Class clsJob
         ' Results are dropped only when discarding is enabled, the result failed, and no single
         ' query passed. Otherwise status is recorded and results exported.
         If fu_discard And discarded And proceedQuery Then
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Success, uID, task_label, my_data_file, "Search results discarded (score of " & hit_number & " less than specified threshold)", t_CurrentResult)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search results discarded (score of " & hit_number & " less than specified threshold)", t_CurrentResult)
         Else
             HangOnStatus(result_line, current_score, hit_number, search_status, results_url, resultinfo.resultsUrl)
             If export_fields > "" Then ExportResults(resultinfo.file, resultinfo.exportpath)
@@ -336,7 +336,7 @@ ErrZoom:
 ' Any runtime error logs the message and pauses the task.
 ErrTrap:
         strBuf = "(MDS1025) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, my_data_file, strBuf, t_CurrentResult)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strBuf, t_CurrentResult)
         ' Resume ends the active handler, so the On Error Resume Next below takes effect.
         Resume ErrTrap2
 
@@ -493,7 +493,7 @@ ErrTrap2:
         Exit Sub
 ErrTrap:
         Dim strBuf As String = "(MDS1028) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Error, uID, task_label, " ", strBuf, False)
+        g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, uID, task_label, " ", strBuf, False)
 
     End Sub
 

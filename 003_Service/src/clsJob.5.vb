@@ -143,7 +143,7 @@ MakeMime_Error:
 
         ' Err.Number and Err.Description come from the error that triggered the jump.
         sMsg = "(MDS1034) " & CStr(Err.Number) & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, sMsg, t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, sMsg, t_CurrentResult)
     End Sub
 
     Protected Sub SubmitSearch()
@@ -170,7 +170,7 @@ MakeMime_Error:
         End If
         If strMime = "" Or no_file Then
             reason = "(MDS1158) No data to upload"
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, reason, t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, reason, t_CurrentResult)
             'No data to upload, whip out before we confuse anyone...
             my_job_searching = False
             PleasePause = False
@@ -244,7 +244,7 @@ MakeMime_Error:
                 ' "problem" or "searchcontrol-error" aborts before any task ID check.
                 Select Case LCase(keyword)
                     Case "problem"
-                        g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1159) " & arg, t_CurrentResult)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1159) " & arg, t_CurrentResult)
                         Exit Sub
                     Case "taskid"
                         t_CurrentFile.mascot_task_id = arg
@@ -252,7 +252,7 @@ MakeMime_Error:
                     Case "actionstring"
                         my_action_string = arg
                     Case "searchcontrol-error"
-                        g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1160) Error return from ms-searchcontrol.exe: " & arg, t_CurrentResult)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1160) Error return from ms-searchcontrol.exe: " & arg, t_CurrentResult)
                         Exit Sub
                 End Select
 
@@ -261,11 +261,11 @@ MakeMime_Error:
 
         ' A task ID of "0" is treated the same as no task ID.
         If String.IsNullOrEmpty(t_CurrentFile.mascot_task_id) OrElse t_CurrentFile.mascot_task_id = "0" Then
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1161) Invalid task ID from client.pl", t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1161) Invalid task ID from client.pl", t_CurrentResult)
             Exit Sub
         End If
         If my_action_string = "" Then
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1162) No action string from client.pl", t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1162) No action string from client.pl", t_CurrentResult)
             Exit Sub
         End If
 
@@ -337,9 +337,9 @@ MakeMime_Error:
             ' Both records get the same title cut to 255 characters.
             .result_comment = Left(my_search_title, 255)
             If sCmdPath = "" Then
-                g_Log.AddEvent(MascotLog.eEventLevel.INFORMATION, uID, task_label, my_data_file, "Search submitted by HTTP", t_CurrentResult)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search submitted by HTTP", t_CurrentResult)
             Else
-                g_Log.AddEvent(MascotLog.eEventLevel.INFORMATION, uID, task_label, my_data_file, "Search submitted at command line", t_CurrentResult)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search submitted at command line", t_CurrentResult)
             End If
         End With
         With t_CurrentFile
@@ -403,7 +403,7 @@ MakeMime_Error:
             End Using
 
         Catch ex As Exception
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1192) " & ex.Message, t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1192) " & ex.Message, t_CurrentResult)
             Return False
         Finally
             My.Computer.FileSystem.CurrentDirectory = initialDirectory
@@ -456,7 +456,7 @@ MakeMime_Error:
             head_response.Close()
         Catch ex As Exception
             ' for unrecognised errors, WebResponse can be null
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1100) " & ex.Message, t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1100) " & ex.Message, t_CurrentResult)
             Return False
         End Try
 
@@ -552,14 +552,14 @@ MakeMime_Error:
                 End Try
             End If
         Catch exio As System.IO.IOException
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1186) " & exio.Message, t_CurrentResult)
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "Is peak list size greater than web server upload limit?", t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1186) " & exio.Message, t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "Is peak list size greater than web server upload limit?", t_CurrentResult)
             Return False
         Catch ex As System.Net.WebException
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1101) " & ex.Message, t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1101) " & ex.Message, t_CurrentResult)
             Return False
         Catch ex As Exception
-            g_Log.AddEvent(MascotLog.eEventLevel.WARNING, uID, task_label, my_data_file, "(MDS1102) " & ex.Message, t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file, "(MDS1102) " & ex.Message, t_CurrentResult)
             Return False
         End Try
         Return True

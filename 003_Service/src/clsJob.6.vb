@@ -230,7 +230,7 @@ Partial Friend Class clsJob
 ERR_HANDLER:
     Dim sMsg As String
     sMsg = sMOD_NAME & Err.Number & ": " & Err.Description
-    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.ErrorEvent, uID, task_label, my_data_file, sMsg, t_CurrentResult)
+    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, sMsg, t_CurrentResult)
 
     Exit Function
 

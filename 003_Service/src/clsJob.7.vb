@@ -32,7 +32,7 @@ Partial Friend Class clsJob
                 ' which always mismatches.
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MZML (.MZML)" Then
                     Dim strDetails As String = "Peak list format in search parameters appears to be incorrect"
-                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Warning, uID, task_label, my_data_file,
+                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file,
                                              strDetails, t_CurrentResult)
                 End If
             Case "mzData"
@@ -40,7 +40,7 @@ Partial Friend Class clsJob
                 sFormat = "FORMAT=mzData (.XML)"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MZDATA (.XML)" Then
                     Dim strDetails As String = "Peak list format in search parameters appears to be incorrect"
-                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Warning, uID, task_label, my_data_file,
+                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file,
                                              strDetails, t_CurrentResult)
                 End If
             Case "DTA"
@@ -48,7 +48,7 @@ Partial Friend Class clsJob
                 sFormat = "FORMAT=Sequest (.DTA)"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "SEQUEST (.DTA)" Then
                     Dim strDetails As String = "Peak list format in search parameters appears to be incorrect"
-                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Warning, uID, task_label, my_data_file,
+                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file,
                                              strDetails, t_CurrentResult)
                 End If
             Case "PKL"
@@ -56,7 +56,7 @@ Partial Friend Class clsJob
                 sFormat = "FORMAT=Micromass (.PKL)"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MICROMASS (.PKL)" Then
                     Dim strDetails As String = "Peak list format in search parameters appears to be incorrect"
-                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Warning, uID, task_label, my_data_file,
+                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file,
                                              strDetails, t_CurrentResult)
                 End If
             Case Else
@@ -64,7 +64,7 @@ Partial Friend Class clsJob
                 sFormat = "FORMAT=Mascot generic"
                 If UCase(GetSearchParameterValue("FORMAT", "")) <> "MASCOT GENERIC" Then
                     Dim strDetails As String = "Peak list format in search parameters appears to be incorrect"
-                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Warning, uID, task_label, my_data_file,
+                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file,
                                              strDetails, t_CurrentResult)
                 End If
         End Select
@@ -151,7 +151,7 @@ Partial Friend Class clsJob
         If IO.File.Exists(MungFilePath(my_data_path, import_filter_output_extension)) Then
             Dim strDetails As String = "Output file already exists (" &
                 MungFilePath(my_data_path, import_filter_output_extension) & ") and will be over-written"
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Warning, uID, task_label, my_data_file,
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file,
                                      strDetails, t_CurrentResult)
         End If
         Try
@@ -166,10 +166,10 @@ Partial Friend Class clsJob
                 End Try
             End If
             Dim GenericArgs As String = ArgString.ToString
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file,
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file,
                                      "Begin " & import_filter_description & " processing",
                                      t_CurrentResult)
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file,
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file,
                                      "Command line: " & import_filter_path & GenericArgs,
                                      t_CurrentResult)
             'Launch format converson with redirection of standard output
@@ -188,7 +188,7 @@ Partial Friend Class clsJob
                 m_GenericProc.StartInfo = oProcStart
                 m_GenericProc.Start()
             Catch ex As System.Exception
-                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                          "(MDS1103) Failed to execute " & import_filter_description & ": " & ex.Message,
                                          t_CurrentResult)
                 ' Exit Function leaves the result False, so the job is not marked as importing.
@@ -204,7 +204,7 @@ Partial Friend Class clsJob
                 ' failure. The value itself is not used.
                 Dim procid As Integer = m_GenericProc.Id
             Catch ex As System.Exception
-                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                          "(MDS1104) Failed to launch " & import_filter_description,
                                          t_CurrentResult)
                 Exit Function
@@ -223,7 +223,7 @@ Partial Friend Class clsJob
             ImportGeneric = True
         Catch excT As System.Exception
             Dim sMessageT As String = "(MDS1037) " & excT.Message
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                      sMessageT, t_CurrentResult)
             Exit Try
         End Try
@@ -249,7 +249,7 @@ Partial Friend Class clsJob
         ' the converter is still running.
         If PleasePause Then
             ' We just gave up on this step
-            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Warning, uID, task_label, my_data_file,
+            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, my_data_file,
                                      "Import abandoned", t_CurrentResult)
             PleasePause = False
             PauseTask()
@@ -302,11 +302,11 @@ Partial Friend Class clsJob
                             ' so a retry is scheduled.
                             Dim sf As String() = Directory.GetFiles(Path.GetDirectoryName(strInFile), Path.GetFileName(strInFile))
                             If sf.Length = 0 Then
-                                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                                          "(MDS1190) No peak list found at " & strInFile,
                                                          t_CurrentResult)
                             ElseIf sf.Length > 1 Then
-                                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                                          "(MDS1193) Wild card path matches multiple files: " & strInFile,
                                                          t_CurrentResult)
                             Else
@@ -316,17 +316,17 @@ Partial Friend Class clsJob
                                         ' File.Move throws if the destination already exists. That
                                         ' lands in the MDS1191 branch and no peak list is stored.
                                         IO.File.Move(strInFile, MungFilePath(my_data_path, import_filter_output_extension))
-                                        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file,
+                                        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file,
                                                                  "Moved peak list from " & strInFile & " to " &
                                                                  MungFilePath(my_data_path, import_filter_output_extension),
                                                                  t_CurrentResult)
                                     Catch excT As System.Exception
-                                        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                                        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                                                  "(MDS1191) Unable to move peak list " & strInFile &
                                                                  ": " & excT.Message, t_CurrentResult)
                                     End Try
                                 Else
-                                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                                              "(MDS1190) No peak list found at " & strInFile,
                                                              t_CurrentResult)
                                 End If
@@ -356,17 +356,17 @@ Partial Friend Class clsJob
                             End If
                         End Using
                     Else
-                        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                                  "(MDS1163) Zero length output from " & import_filter_description,
                                                  t_CurrentResult)
                     End If
                 Else
-                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                    Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                              "(MDS1164) No output from " & import_filter_description,
                                              t_CurrentResult)
                 End If
             Else
-                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file,
+                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file,
                                          "(MDS1165) " & import_filter_description & " exited without error message, presume crashed",
                                          t_CurrentResult)
             End If
@@ -389,7 +389,7 @@ Partial Friend Class clsJob
                 next_class_action = Date.FromOADate(Now.ToOADate + no_data_delay / 3600 / 24)
                 ServiceGeneric = False
             Else
-                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file,
+                Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file,
                                          "End processing with " & import_filter_description,
                                          t_CurrentResult)
                 ServiceGeneric = True

@@ -18,7 +18,7 @@ Partial Friend Class clsJob
         ' Other search types return with sData unchanged.
         If UCase$(GetSearchParameterValue("SEARCH", sData)) = "PMF" Then
 
-            g_Log.AddEvent(MascotLog.eEventLevel.Verbose, uID, task_label, my_data_file, "Filtering out stop masses", t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Filtering out stop masses", t_CurrentResult)
 
             Dim mass_type As Short
             ' Column 0 of the stop file is used for MONOISOTOPIC and column 1 for anything else,
@@ -104,7 +104,7 @@ Partial Friend Class clsJob
 
 HandleError:
         Dim strError As String = "(MDS1039) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, my_data_file, strError, t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strError, t_CurrentResult)
 
     End Sub
 
@@ -172,7 +172,7 @@ HandleError:
 
 HandleError:
         Dim strError As String = "(MDS1040) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, " ", strError, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", strError, False)
 
         Return strValue
     End Function
@@ -241,7 +241,7 @@ HandleError:
 
 HandleError:
         Dim strError As String = "(MDS1058) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, " ", strError, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", strError, False)
         Return new_file_count
     End Function
 
@@ -316,7 +316,7 @@ HandleError:
         On Error GoTo HandleError
         my_job_searching = False
 
-        g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, my_data_file, "(MDS1166) Abandoning search", t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1166) Abandoning search", t_CurrentResult)
         ' A fixed past date is written to next_action before the row is saved.
         t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
 
@@ -335,7 +335,7 @@ HandleError:
 
 HandleError:
         Dim AdditionalInfo As String = "(MDS1065) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, my_data_file, AdditionalInfo, t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, AdditionalInfo, t_CurrentResult)
         ' After an error, the task is paused whether or not a pause was requested.
         Resume CleanUp
 CleanUp:
@@ -360,7 +360,7 @@ CleanUp:
                 iFileCount = Me.FindFile(filename, "*", sFileScope, dicFilesToInclude, True, False)
                 iTotalFiles = TruncateLong(Utilities.GetFolderSize(filename, True))
             Catch ex As Exception
-                g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, filename, "(MDS1178) " & ex.Message, t_CurrentResult)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, filename, "(MDS1178) " & ex.Message, t_CurrentResult)
                 Return iTotalFiles
             End Try
         Else
@@ -384,7 +384,7 @@ CleanUp:
             Next
         Catch e As Exception
             Dim Message As String = "(MDS1066) " & e.Message
-            g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, filename, Message, t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, filename, Message, t_CurrentResult)
             Return iTotalFiles
         End Try
         ' For example, 5000 bytes with a failed open gives -5000.
@@ -479,7 +479,7 @@ CleanUp:
 HandleError:
         ' Can't open file or locked
         Dim strError As String = "(MDS1073) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, my_data_file, strError, t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, strError, t_CurrentResult)
         Resume CloseFile
 CloseFile:
         ' Not going to do anything about an error when trying to close the file
@@ -582,7 +582,7 @@ CloseFile:
                                 Case "Micromass (.PKL)" : reformatPKL(strPath, reader)
                                 Case Else
                                     ' The merge file is left partly written and no row is added.
-                                    g_Log.AddEvent(MascotLog.eEventLevel.ErrorsOnly, uID, task_label, "", "(MDS1182) File format cannot be merged in Daemon: " & strType, False)
+                                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, "", "(MDS1182) File format cannot be merged in Daemon: " & strType, False)
                                     Return blnMergedOK
                             End Select
                         End If

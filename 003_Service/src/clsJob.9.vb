@@ -327,7 +327,7 @@ Partial Friend Class clsJob
                 Else
                     myMsg = "Unable to login to Mascot Server (" & sURL & "): " & sErrString
                 End If
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1169) " & myMsg, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1169) " & myMsg, False)
                 'don't pause the task - the central Mascot Daemon will handle this case
             End If
 
@@ -338,7 +338,7 @@ Partial Friend Class clsJob
 ' login.
 L0:
         myMsg = "(MDS1078) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", myMsg, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", myMsg, False)
         Return True
     End Function
 
@@ -408,7 +408,7 @@ L0:
 
 L0:
         sErrString = "(MDS1079) " & Err.Number & ": " & Err.Description
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", sErrString, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sErrString, False)
         Return False
     End Function
 
@@ -453,7 +453,7 @@ L0:
         errString2 = "(MDS1080) " & Err.Number & ": " & Err.Description
         'don't pause the task - the central Mascot Daemon will handle this case
         'also, possibly have got in here because the maximum number of connections to the server has been exceeded
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", errString2, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", errString2, False)
         Return False
 
     End Function
@@ -569,7 +569,7 @@ L0:
                 If ((InStr(sAckResponse, "error=") = 0) Or (InStr(sAckResponse, "errorstring=") = 0) Or (InStr(sAckResponse, "sessionID=") = 0) Or (InStr(sAckResponse, sessionID) = 0)) Then
                     If Not bSilent Then
                         sErrString = "(MDS1171) Mascot Daemon is not permitted to connect to " & sURL
-                        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", sErrString, False)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sErrString, False)
                     End If
 
                     Return False
@@ -579,7 +579,7 @@ L0:
                 ' suppresses the log entry.
                 If Not bSilent Then
                     sErrString = "(MDS1170) Unable to connect to " & sURL
-                    g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", sErrString, False)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sErrString, False)
                 End If
                 Return False
             End If
@@ -593,7 +593,7 @@ L0:
             ' A non-zero exit code is logged only when the call waited for the process. Otherwise
             ' the value does not come from a finished process.
             If (WaitForFinish And (myExecCmd <> 0)) Then
-                g_Log.AddEvent(MascotLog.eEventLevel.Information, uID, task_label, my_data_file, "Return value from " & CmdLine & " was " & CStr(myExecCmd), t_CurrentResult)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Return value from " & CmdLine & " was " & CStr(myExecCmd), t_CurrentResult)
 
             End If
             Return myExecCmd
@@ -609,7 +609,7 @@ L0:
     End Function
     Private Function AbandonGeneric() As Boolean
         'for now, at least, simply abandon the task until the system administrator decides it's time to run it
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1177) Pausing data import task because of a task database problem", t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1177) Pausing data import task because of a task database problem", t_CurrentResult)
         ' PleasePause is cleared before PauseTask is called. The function always returns False.
         PleasePause = False
         PauseTask()

@@ -80,9 +80,6 @@ Partial Friend Class clsJob
     Public task_mascot_url As String
 
     'Local variables
-    Protected Const strBoundary = "---------------------------gc0p4Jq49782jU35Frq980"
-    Protected Const strHeader = "multipart/form-data; boundary=" & strBoundary & vbNewLine
-    Protected Const strContent = "Content-Disposition: form-data; name="
     Protected FirstTime As Boolean
     Protected strMimeProto As String
     Protected strMime As String
@@ -142,7 +139,7 @@ Partial Friend Class clsJob
         Exit Sub
 ErrHandler:
         'User-defined error handler goes here.
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, 0, " ", " ", "(MDS1012) " & Err.Number & ": " & Err.Description, False)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1012) " & Err.Number & ": " & Err.Description, False)
     End Sub
 
     Public Sub StartTimer(dInterval As Double)
@@ -166,7 +163,7 @@ ErrHandler:
 
     Public Sub StartTimer()
         If m_Timer Is Nothing Then
-            Throw New MascotException(MascotLog.eEventLevel.Error, uID, task_label, " ", "Timer started without being initialised")
+            Throw New MascotException(MascotLog.eEventLevel.eError, uID, task_label, " ", "Timer started without being initialised")
         End If
         m_Timer.Start()
     End Sub
@@ -199,7 +196,7 @@ ErrHandler:
                 Take_Action()
             Catch ex As Exception
                 Dim sMessage As String = "(MDS1001) " & ex.Message
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", sMessage, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sMessage, False)
             Finally
                 ' Both flags are released here whether Take_Action succeeds or throws.
                 Interlocked.Exchange(m_iSharedSyncPoint, 0)
@@ -215,7 +212,7 @@ ErrHandler:
                 Take_Action()
             Catch ex As Exception
                 Dim sMessage As String = "(MDS1002) " & ex.Message
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", sMessage, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sMessage, False)
             Finally
                 Interlocked.Exchange(m_iSyncPoint, 0)
                 ' Stop then Start restarts the countdown, so the next tick comes a full interval
@@ -236,9 +233,9 @@ ErrHandler:
         ' daemon permission, and any failure pauses the task for this tick.
         If sessionID = "" Then
             If IsServerAlive(task_mascot_url, "Mascot Daemon Engine") Then
-                g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, " ", "Connected to Mascot server at " & task_mascot_url, False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, " ", "Connected to Mascot server at " & task_mascot_url, False)
             Else
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, " ", "(MDS1141) Mascot server at " & task_mascot_url & " is not functioning correctly.", False)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", "(MDS1141) Mascot server at " & task_mascot_url & " is not functioning correctly.", False)
                 PauseTask()
                 Exit Sub
             End If
@@ -398,13 +395,13 @@ ErrHandler:
                         t_CurrentFile.result_number = t_CurrentResult.result_number
                         Dim files = New DaemonFileTable(mascotDbConnection, uID)
                         If Not TryToUpdateRow(files, t_CurrentFile) Then
-                            g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, my_data_file, "Unable to update row in files table", t_CurrentResult)
+                            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Unable to update row in files table", t_CurrentResult)
                             PleasePause = False
                             PauseTask()
                             Exit Sub
                         End If
                     Else
-                        g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, my_data_file, "Unable to add row to results table", False)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Unable to add row to results table", False)
                         PleasePause = False
                         PauseTask()
                         Exit Sub
@@ -422,7 +419,7 @@ ErrHandler:
             If File.Exists(rover_path) Then
                 StatusInfo.TaskId = t_CurrentFile.mascot_task_id
             End If
-            g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, my_data_file, "Search has already been submitted", t_CurrentResult)
+            g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search has already been submitted", t_CurrentResult)
             Exit Sub
         End If
 
@@ -454,7 +451,7 @@ ErrHandler:
                     End If
                 Case "Mascot Distiller"
                     If Not InitialiseDistiller() Then
-                        g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, my_data_file, "Pausing task because of Distiller problem", t_CurrentResult)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of Distiller problem", t_CurrentResult)
                         PleasePause = False
                         PauseTask()
                         Exit Sub
@@ -468,7 +465,7 @@ ErrHandler:
                         Using mascotDbConnection = New MascotDBConnection(strADOConnect, iOdbcDbEngine)
                             Dim files = New DaemonFileTable(mascotDbConnection, uID)
                             If Not TryToUpdateRow(files, t_CurrentFile) Then
-                                g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, my_data_file, "Pausing task because of a task database problem", t_CurrentResult)
+                                g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", t_CurrentResult)
                                 PleasePause = False
                                 PauseTask()
                                 Exit Sub
@@ -499,7 +496,7 @@ L0:
                 Dim files = New DaemonFileTable(mascotDbConnection, uID)
                 If Not TryToUpdateRow(files, t_CurrentFile) Then
                     merge_data_files = False
-                    g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, my_data_file, "Pausing task because of a task database problem", t_CurrentResult)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", t_CurrentResult)
                     PleasePause = False
                     PauseTask()
                 End If
@@ -521,16 +518,16 @@ L0:
         If blFileOK = False Then
             If GetFieldOrDefault(t_CurrentFile.intermediate, "") <> "" Then
                 'File already imported
-                g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1142) No queries selected for repeat search?", t_CurrentResult)
+                g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1142) No queries selected for repeat search?", t_CurrentResult)
             Else
                 'File not imported previously
                 Select Case import_filter
                     Case "--- None ---"
-                        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1143) Could not read data file, is it a text file?", t_CurrentResult)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1143) Could not read data file, is it a text file?", t_CurrentResult)
                     Case "Mascot Distiller"
-                        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1144) No data from Mascot Distiller (check parameters)", t_CurrentResult)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1144) No data from Mascot Distiller (check parameters)", t_CurrentResult)
                     Case Else
-                        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1145) No output from " & import_filter_description & " (check parameters)", t_CurrentResult)
+                        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1145) No output from " & import_filter_description & " (check parameters)", t_CurrentResult)
                 End Select
             End If
 
@@ -539,7 +536,7 @@ L0:
                 Dim files = New DaemonFileTable(mascotDbConnection, uID)
 
                 If Not TryToUpdateRow(files, t_CurrentFile) Then
-                    g_Log.AddEvent(MascotLog.eEventLevel.Info, uID, task_label, my_data_file, "Pausing task because of a task database problem", t_CurrentResult)
+                    g_Log.AddEvent(MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Pausing task because of a task database problem", t_CurrentResult)
                     PleasePause = False
                     PauseTask()
                     Exit Sub
@@ -581,7 +578,7 @@ L0:
         Exit Sub
 ErrHandler:
         'User-defined error handler goes here.
-        g_Log.AddEvent(MascotLog.eEventLevel.Error, uID, task_label, my_data_file, "(MDS1013) " & Err.Number & ": " & Err.Description, t_CurrentResult)
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1013) " & Err.Number & ": " & Err.Description, t_CurrentResult)
     End Sub
 
 End Class

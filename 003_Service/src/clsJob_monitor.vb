@@ -102,7 +102,7 @@ Partial Friend Class clsJob
 									Try
 										.file_size = TruncateLong(Utilities.GetFolderSize(fileuri, False))
 									Catch ex As Exception
-										Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Critical_Events, _
+										Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, _
 										 uID, task_label, " ", ex.Message, False)
 										' A size of -1 can never equal a positive size from
 										' Verify4Monitor, so the row cannot pass the readiness
@@ -147,7 +147,7 @@ Partial Friend Class clsJob
 								Try
 									.file_size = TruncateLong(Utilities.GetFolderSize(fileuri, False))
 								Catch ex As Exception
-									Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Critical_Events, _
+									Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, _
 									 uID, task_label, " ", ex.Message, False)
 									.file_size = -1
 								End Try
@@ -255,7 +255,7 @@ MonitorPrepExit:
                             t_CurrentFile = afile
                             Exit For
                         Else
-                            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error_Events, uID, task_label, " ", _
+                            Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", _
                              "(MDS1156) " & afile.file_name & " does not exist", False)
                             afile.next_action = #1/1/2001 1:01:01 AM#
                             If TryToUpdateRow(tblFile, afile) = False Then
@@ -276,7 +276,7 @@ MonitorPrepExit:
 
 FollowPrepErr:
         sSQL = "(MDS1030) " & CStr(Err.Number) & ": " & Err.Description
-        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error_Events, uID, task_label, " ", sSQL, False)
+        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sSQL, False)
         next_class_action = DateTime.FromOADate(Now.ToOADate + (follower_action_delay / 3600 / 24))
     End Function
 
@@ -311,7 +311,7 @@ FollowPrepErr:
 						t_CurrentFile = afile
 						Exit For
 					Else
-						Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error_Events, uID, task_label, " ", _
+						Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", _
 						 "(MDS1157) " & afile.file_name & " does not exist or is empty", False)
 						afile.next_action = #1/1/2001 1:01:01 AM#
 						If TryToUpdateRow(tblFile, afile) = False Then
@@ -326,7 +326,7 @@ FollowPrepErr:
 
 BatchPrepErr:
 		sSQL = "(MDS1031) " & CStr(Err.Number) & ": " & Err.Description
-		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error_Events, uID, task_label, " ", sSQL, False)
+		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sSQL, False)
 	End Function
 
 	Protected Sub PrepDataPathParams()
@@ -380,7 +380,7 @@ BatchPrepErr:
 
 SUB_ERR:
 		errstr = "(MDS1033) " & CStr(Err.Number) & ": " & Err.Description
-		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error_Events, uID, task_label, my_data_file, errstr, t_CurrentResult)
+		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, errstr, t_CurrentResult)
 	End Sub
 
 	Protected Function SlurpCompleteFile(ByRef infile As String) As String
@@ -404,7 +404,7 @@ SUB_ERR:
 SUB_ERR:
 		Dim msg As String
 		msg = "(MDS1068) " & CStr(Err.Number) & ": " & Err.Description
-		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.Error_Events, uID, task_label, my_data_file, msg, t_CurrentResult)
+		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, msg, t_CurrentResult)
 		' Resuming into cleanup ends the error state so the file handle can still be closed.
 		Resume SUB_CLEANUP
 SUB_CLEANUP:

@@ -182,6 +182,11 @@ Module modGlobal
         Public ErrorCode As Long
     End Structure
 
+    ' Submission state of a file while a job works on it (DaemonFileRow.state)
+    Public Enum eJobStates
+        SUBMITTING = 1
+    End Enum
+
     Public Structure ODBC_CONNECTION_PARAMS
         Public engine As Integer
         Public driver As String
@@ -219,6 +224,8 @@ Module modGlobal
     Public Const FILE_NOTIFY_CHANGE_CREATION As Integer = &H40
     Public Const FILE_NOTIFY_CHANGE_SECURITY As Integer = &H100
     Public Const INVALID_HANDLE_VALUE As Integer = (-1)
+    Public Const WAIT_OBJECT_0 As Integer = 0
+    Public Const FILE_ACTION_ADDED As Integer = 1
     Public Const ERROR_INVALID_FUNCTION As Integer = 1
 
     ' from Shell Ex help desktop.chm
@@ -234,11 +241,11 @@ Module modGlobal
         Try
 
             ' Create defaults in the registry if the registry keys/values do not exist
-            Dim objPref As New MascotLib.PreferenceStore(MascotLib.PreferenceStore.eArea.User, "Preferences", False)
+            Dim objPref As New MascotLib.PreferenceStore(MascotLib.PreferenceStore.eArea.eUser, "Preferences", False)
             Dim AllSettings As MascotLib.StringDictionary = objPref.GetAllSettings()
             If AllSettings.Count() = 0 Then
 
-                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", "(MDS1187) Unable to load preferences from registry.", _
+                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1187) Unable to load preferences from registry.", _
                                         True)
                 Return False
             End If
@@ -285,7 +292,7 @@ Module modGlobal
                     Case "BaseUrl"
                         If Setting.Length() < 15 Or Not (Setting.StartsWith("http://") Or Setting.StartsWith("https://")) Then
                             sErr = "(MDS1175) Mascot URL must start with http:// or https://"
-                            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, _
+                            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, _
                                          False)
                             Return False
 
@@ -373,7 +380,7 @@ Module modGlobal
 
             If default_mascot_url = "" Then
                 sErr = "(MDS1176) No default Mascot URL in registry"
-                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, _
+                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, _
                   False)
                 Return False
             End If
@@ -391,7 +398,7 @@ Module modGlobal
 
                 strADOConnect = sb.ToString()
 
-                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Info, 0, " ", " ", "Using embedded VistaDB database: " + ODBC.database, False)
+                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, 0, " ", " ", "Using embedded VistaDB database: " + ODBC.database, False)
             Else
                 ' Note that this string can and will contain a password, so don't assign 
                 ' it to a global variable that might appear in trace or debug messages.
@@ -412,7 +419,7 @@ Module modGlobal
                     Dim strPasswordMasked As String = ODBC.password.Replace(strPassword, "******")
                     sb.Replace(ODBC.password, strPasswordMasked)
                 End If
-                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Info, 0, " ", " ", "Database connection string: " + sb.ToString(), False)
+                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, 0, " ", " ", "Database connection string: " + sb.ToString(), False)
             End If
 
             Using objMasterConnection As New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
@@ -444,7 +451,7 @@ Module modGlobal
 
         Catch ex As Exception
             sErr = "(MDS1042) " & Err.Number & ": " & Err.Description
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, _
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, _
                                 True)
         Finally
 
@@ -470,7 +477,7 @@ Module modGlobal
         Catch objEx As Exception
             ' can come back Required library MASCOTC_v23.dll or MascotDistillerMedia.dll not licensed (ErrorCode -2147220991)
             If DirectCast(objEx, System.Runtime.InteropServices.COMException).ErrorCode <> -2147221164 Then ' Class not registered (-2147221164)
-                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", "(MDS1107) " + objEx.Message, False)
+                MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1107) " + objEx.Message, False)
             End If
             Return bRetVal
         End Try
@@ -486,15 +493,15 @@ Module modGlobal
                 If I < UBound(vValues) Then sDistillerVersion = sDistillerVersion & "."
             Next I
         Catch ex As Exception
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", "(MDS1108) " + ex.Message, False)
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", "(MDS1108) " + ex.Message, False)
             Return bRetVal
         End Try
         If Val(sDistillerVersion) < 2.6 Then
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, 0, " ", " ", _
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, 0, " ", " ", _
                                         "Found unsupported version of Mascot Distiller library (MDRO) version " + sDistillerVersion, False)
             Return bRetVal
         End If
-        MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Info, 0, " ", " ", "Found Mascot Distiller library (MDRO) version " & sDistillerVersion, False)
+        MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, 0, " ", " ", "Found Mascot Distiller library (MDRO) version " & sDistillerVersion, False)
         ' Now to unlock the Distiller licence
         If Val(sDistillerVersion) >= 2.3 Then
             sReply = CIMClientResponse("ff0a27e4-91df-4689-8478-be9cd6808c35", objAgentMgr.Context)
@@ -507,7 +514,7 @@ Module modGlobal
             objAgentMgr.Register(sReply)
             objAgentMgr.Probe(0)
         Catch ex As Exception
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, 0, " ", " ", _
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, 0, " ", " ", _
                                        "Unable to locate a valid product licence for using Mascot Distiller as data import filter", False)
             Return bRetVal
         End Try
@@ -521,7 +528,7 @@ Module modGlobal
         Dim sTmp As String = Path.Combine(My.Application.Info.DirectoryPath, "dummy.rov")
         hResult = FindExecutable(sTmp, Nothing, myBuf)
         If hResult <= 22 Or IsNothing(myBuf) Or myBuf = Strings.Space(255) Then
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Warning, 0, " ", " ", _
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eWarning, 0, " ", " ", _
                         "No file association found for Distiller project files (*.rov). Suggest re-installing Distiller.", False)
         Else
             I = CShort(InStr(myBuf, vbNullChar))
@@ -545,7 +552,7 @@ Module modGlobal
         ' Have we got a modern enough version of Mascot Distiller?
         If Val(sDistillerVersion) >= 2.3 Then
             sReply = MascotLib.Utilities.GetCommandOutput(Path.Combine(myDistillerPath, sDistillerExe), "/version", True, False, True)
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.Info, 0, " ", " ", _
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, 0, " ", " ", _
                 "Found Mascot Distiller Workstation version " + sReply, False)
 
             ' Do we need to apply a patch to fix a security vulnerability in pre-2.3.1.1101?
@@ -593,7 +600,7 @@ Module modGlobal
                 myHex = myHex & ":" & CStr(rc)
             End If
             Dim sErr As String = "(MDS1075) " & CStr(-2147220991) & ": CIMClientResponse " & myHex
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, False)
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, False)
         End If
     End Function
 
@@ -605,7 +612,7 @@ Module modGlobal
             Utilities._TryToUpdate(Table)
         Catch ex As Exception
             sErr = "(MDS1110) Error updating " & Table.ToString() & " " & ex.Message
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, False)
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, False)
             bOK = False
         End Try
         TryToUpdate = bOK
@@ -620,7 +627,7 @@ Module modGlobal
             Utilities._TryToUpdateRow(Table, Row)
         Catch ex As Exception
             sErr = "(MDS1188) Error updating " & Table.ToString() & " " & ex.Message
-            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, False)
+            MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, False)
             bOK = False
         End Try
         TryToUpdateRow = bOK
@@ -642,7 +649,7 @@ Module modGlobal
                 End If
                 If I > 10 Then
                     sErr = "(MDS1111) Error adding record to " & Table.Source & " " & ex.Message
-                    MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, False)
+                    MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, False)
                     iID = 0
                     Exit Do
                 End If
@@ -702,7 +709,7 @@ Module modGlobal
 
 ErrorHandler:
         Dim sErr As String = "(MDS1043) " & Err.Number & ": " & Err.Description
-        MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.CriticalError, 0, " ", " ", sErr, False)
+        MascotLib.Utilities.g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", sErr, False)
     End Function
 
     Public Function tolVal(ByRef tolerance As Single, ByRef unit As String, _
@@ -892,5 +899,96 @@ ErrorHandler:
         End If
     End Function
 
+    ' --------------------------------------------------------------------
+    ' Runs one SQL statement through a command whose connection is set and open.
+    Public Sub SimpleSQLExecute(ByVal command As Object, ByVal sql As String)
+        command.CommandText = sql
+        command.ExecuteNonQuery()
+    End Sub
+
+    ' --------------------------------------------------------------------
+    ' Creates the task database tables that do not exist yet, and adds to existing tables the
+    ' columns that an older version of the database lacks. The caller writes the version row.
+    ' Column types: K integer key, I integer, S short, B flag (stored as 1/0), D date and time,
+    ' F single, T text, V text of up to 255 characters.
+    Public Function UpdateDbCreateNewTables(ByVal connection As Object, ByVal engine As Integer) As Boolean
+        Dim tables As String(,) = {
+            {"Mascot_Daemon_Tasks", "task_UID K,task_label T,parameter_set T,import_filter T,filter_options T,schedule_type T," &
+                "new_files_only B,start_time D,monitor_directory T,monitor_filename T,follow_up S,fu_score I,fu_repeat B," &
+                "fu_number I,fu_interval T,fu_move B,fu_discard B,fu_task T,task_status T,sub_directories B,user_name T," &
+                "computer_name T,auto_print B,pre_task_command T,pre_task_wait B,pre_task_halt B,pre_search_command T," &
+                "pre_search_wait B,pre_search_halt B,post_search_command T,post_search_wait B,post_search_halt B," &
+                "post_task_command T,post_task_wait B,post_task_halt B,action_request T,action_response T,merge_data_files B," &
+                "search_priority S,mascot_user_id T,filter_fields T,export_fields T,start_after T,msm_user_name T,msm_group_name T"},
+            {"Mascot_Daemon_Files", "file_number K,task_UID I,file_name T,next_action D,file_comment V,file_size I," &
+                "size_checked D,intermediate T,sample_number I,mascot_task_id T,peak_list T,result_number I"},
+            {"Mascot_Daemon_Results", "result_number K,task_UID I,accession T,hit_mass I,hit_score I,title_text T," &
+                "seq_database T,input_data_file T,result_url T,submitted D,returned D,result_comment T,auto_print B," &
+                "distiller_project T,event_log_message V,mascot_task_id T"},
+            {"Mascot_Daemon_Parameters", "parameter_set_label V,COM T,SEG F,TOL F,TOLU T,ITOL F,ITOLU T,PFA I,DB T,MODS T," &
+                "MASS T,CLE T,SEARCH T,USERNAME T,USEREMAIL T,CHARGE T,REPORT I,OVERVIEW T,FORMAT T,IT_MODS T,PRECURSOR F," &
+                "TAXONOMY T,REPTYPE T,ICAT T,INSTRUMENT T,QUANTITATION T,PEP_ISOTOPE_ERROR I,DECOY T,ERRORTOLERANT T," &
+                "last_modified D,TARGET_FDR_PERCENT T,CROSSLINKING T,ET_CLASSIFICATIONS T,PERCOLATE T,ML_ADAPTER_PARAM T"},
+            {"Mascot_Daemon_Events", "event_number K,user_name T,computer_name T,event_type T,date_time D,task_number I," &
+                "task_label T,data_file T,message T"},
+            {"Mascot_Daemon_Heartbeat", "row_number K,computer_name T,last_modified D"},
+            {"Mascot_Daemon_DB_ver", "sVersion T"}}
+
+        ' The SQL types of K I S B D F T V for each engine; PostgreSQL takes no 1/0 in a boolean column
+        Dim sTypes As String = "integer primary key|integer|smallint|smallint|datetime|real|text|varchar(255)"
+        Select Case engine
+            Case MascotDataAccess.MascotDBConnection.eDbEngine.Postgre
+                sTypes = sTypes.Replace("datetime", "timestamp")
+            Case MascotDataAccess.MascotDBConnection.eDbEngine.Oracle
+                sTypes = "number(10) primary key|number(10)|number(5)|number(5)|date|binary_float|nvarchar2(2000)|nvarchar2(255)"
+            Case MascotDataAccess.MascotDBConnection.eDbEngine.SQLserver
+                sTypes = "int primary key|int|smallint|smallint|datetime|real|nvarchar(max)|nvarchar(255)"
+        End Select
+        Dim types() As String = sTypes.Split("|"c)
+
+        Dim command As Object
+        If engine = MascotDataAccess.MascotDBConnection.eDbEngine.VistaDB Then
+            command = New VistaDB.Provider.VistaDBCommand()
+        Else
+            command = New System.Data.Odbc.OdbcCommand()
+        End If
+        command.Connection = connection
+        Try
+            For t As Integer = 0 To tables.GetUpperBound(0)
+                ' The columns the table has now, or Nothing when there is no such table
+                Dim existing As New List(Of String)
+                Try
+                    command.CommandText = "select * from " & tables(t, 0) & " where 1 = 0"
+                    Using rd As IDataReader = command.ExecuteReader()
+                        For Each row As DataRow In rd.GetSchemaTable().Rows
+                            existing.Add(row("ColumnName").ToString().ToLower())
+                        Next
+                    End Using
+                Catch ex As Exception
+                    existing = Nothing
+                End Try
+
+                Dim columns As New List(Of String)
+                For Each sColumn As String In tables(t, 1).Split(","c)
+                    Dim parts() As String = sColumn.Split(" "c)
+                    ' MySQL reserves row_number
+                    Dim sName As String = If(engine = MascotDataAccess.MascotDBConnection.eDbEngine.mySQL And parts(0) = "row_number", "`row_number`", parts(0))
+                    Dim sDef As String = sName & " " & types("KISBDFTV".IndexOf(parts(1)))
+                    If existing Is Nothing Then
+                        columns.Add(sDef)
+                    ElseIf Not existing.Contains(parts(0).ToLower()) Then
+                        SimpleSQLExecute(command, "ALTER TABLE " & tables(t, 0) & " ADD " & sDef.Replace(" primary key", ""))
+                    End If
+                Next
+                If existing Is Nothing Then
+                    SimpleSQLExecute(command, "CREATE TABLE " & tables(t, 0) & " (" & String.Join(", ", columns) & ")")
+                End If
+            Next
+        Catch ex As Exception
+            MascotLib.Utilities.g_Log?.AddEvent(MascotLib.MascotLog.eEventLevel.eError, 0, " ", " ", "Unable to create or update the task database tables: " & ex.Message, False)
+            Return False
+        End Try
+        Return True
+    End Function
 
 End Module

@@ -464,6 +464,8 @@ Public Class MascotLog
 
         'Write time,signal,message to file.
         If Not (m_twLogFile Is Nothing) Then
+            ' Another process may have written to the log since: append at its end
+            DirectCast(m_twLogFile, StreamWriter).BaseStream.Seek(0, SeekOrigin.End)
             ' Fields are category, time, date, task, label, data file and message. Time and
             ' date follow the current culture format.
             m_twLogFile.WriteLine(sCategoryString & "," _

@@ -40,7 +40,6 @@ Module SearchServer
         "[INSTRUMENT]", "Default", "ESI-QUAD-TOF", "ESI-TRAP", "ESI-FTICR", "MALDI-TOF-TOF", "ETD-TRAP", "",
         "[QUANTITATION]", "None", String.Join(vbLf, QuantMethods.Select(Function(m) m(0))), "",
         "[CROSSLINKING]", "None", "DSS", "BS3", "",
-        "[CHARGE]", "1+", "2+", "3+", "4+", "5+", "6+", "7+", "8+", "1+, 2+ and 3+", "2+ and 3+", "3+ and 4+", "Mr", "",
         "[REPORT]", "AUTO", "5", "10", "20", "30", "50", "100", "200", "",
         "[TARGET_FDR_PERCENT]", "(no target)", "0.1%", "0.2%", "0.5%", "1%", "2%", "5%", "",
         "[MOD_CLASSES]", "Artefact", "Chemical derivative", "Isotopic label", "Multiple", "Post-translational", ""})

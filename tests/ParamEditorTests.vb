@@ -1,0 +1,161 @@
+Imports System.Threading
+Imports System.Windows.Forms
+Imports MascotLib
+
+''' <summary>
+''' The GUI (with the search-server stand-in), started once for the Parameter Editor tests.
+''' </summary>
+Public Class ParamEditorFixture
+    Implements IDisposable
+    Public Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "param_tests")
+    Friend ReadOnly Main As Daemon.frmMain
+    Private ReadOnly Server As Process
+
+    Public Sub New()
+        If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
+        Directory.CreateDirectory(Dir)
+        For Each sFile In {"daemon_di_utils.xml", "daemon_di_utils_1.xsd"}
+            File.Copy(Path.Combine(AppContext.BaseDirectory, sFile), Path.Combine(Dir, sFile))
+        Next
+        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
+            For Each kv As String() In {"OdbcDbEngine|5", "OdbcDbDatabase|" & Path.Combine(Dir, "TaskDB.vdb5"), "BaseUrl|http://127.0.0.1:18296/mascot/cgi/", "AppDataPath|" & Dir,
+                                        "PeakListRoot|" & Path.Combine(Dir, "MGF"), "ParametersFromFile|1", "ShowAllMods|0"}.Select(Function(s) s.Split("|"c))
+                p.SetValue(kv(0), kv(1))
+            Next
+        End Using
+        Using p As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", True)
+            p.SetValue("AppDataPath", Dir)
+        End Using
+        Server = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "SearchServer.exe")}"" 18296") With {.UseShellExecute = False})
+        Thread.Sleep(2000)
+        Main = Daemon.My.MyProject.Forms.frmMain
+        Main.Show()
+        Main.tabMain.SelectedIndex = 3
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Daemon.modGlobalGUI.ParamDirty = False
+        Main.Close()
+        Using helper As New MascotServiceHelper
+            If helper.BlipService(True) Then helper.StopMascotDaemonService(True)
+        End Using
+        Server.Kill()
+    End Sub
+End Class
+
+Public Class ParamEditorTests
+    Implements IClassFixture(Of ParamEditorFixture)
+    Private ReadOnly Main As Daemon.frmMain
+
+    Public Sub New(fixture As ParamEditorFixture)
+        Main = fixture.Main
+        Daemon.modGlobalGUI.ParamDirty = False
+        Main.cmdParamNew.PerformClick()
+    End Sub
+
+    ' Runs open (which shows a dialog of type T) while act works the dialog
+    Private Shared Sub WithDialog(Of T As Form)(act As Action(Of T), open As Action)
+        Using tm As New Windows.Forms.Timer With {.Interval = 200}
+            AddHandler tm.Tick, Sub()
+                                    Dim f As T = Application.OpenForms.OfType(Of T).FirstOrDefault()
+                                    If f IsNot Nothing AndAlso f.Visible Then tm.Stop() : act(f)
+                                End Sub
+            tm.Start()
+            open()
+        End Using
+    End Sub
+
+    Private Function EditorState() As String
+        Dim m = Main
+        Return String.Join("|", {m.txtParamCOM.Text, m.txtParamTOL.Text, m.cboParamTOLU.Text, m.cboParamPFA.Text, m.cboParamCLE.Text, m.cboParamCHARGE.Text,
+            m.cboParamREPORT.Text, m.cboParamTARGET_FDR_PERCENT.Text, m.cboParamTAXONOMY.Text, m.optParamMASS_avg.Checked, m.chkParamSEARCH.Checked,
+            m.chkParamDECOY.Checked, m.chkParamERRORTOLERANT.Checked, m.chkParamPERCOLATE.Checked, m.cboParamCrossLinking.Text,
+            String.Join(",", m.lstParamDB.Items.Cast(Of Object)), String.Join(",", m.lstParamMODS.Items.Cast(Of Object)), String.Join(",", m.lstParamIT_MODS.Items.Cast(Of Object))})
+    End Function
+
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub SavedSetOpensWithTheSameControls(fromFile As Boolean)
+        Utilities.g_bparametersFromFile = fromFile
+        Try
+            Main.txtParamCOM.Text = "round trip"
+            Main.txtParamTOL.Text = "10"
+            Main.cboParamTOLU.SelectedItem = "ppm"
+            Main.cboParamPFA.SelectedIndex = 2
+            Main.cboParamCLE.SelectedItem = "Lys-C"
+            Main.cboParamREPORT.SelectedItem = "AUTO"
+            Main.cboParamTARGET_FDR_PERCENT.SelectedItem = "5%"
+            Main.optParamMASS_avg.Checked = True
+            Main.chkParamDECOY.Checked = True
+            Main.chkParamPERCOLATE.Checked = True
+            Main.lstParamDB.Items.AddRange({"SwissProt", "contaminants"})
+            Main.lstParamMODS.Items.Add("Carbamidomethyl (C)")
+            Main.lstParamIT_MODS.Items.AddRange({"Oxidation (M)", "Phospho (ST)"})
+            Dim sState As String = EditorState()
+            Dim sName As String = If(fromFile, Path.Combine(ParamEditorFixture.Dir, "parameters", "trip.par"), "trip")
+            Main.lblParamPfile.Tag = sName
+            Main.cmdParamSave.PerformClick()
+            Assert.False(Daemon.modGlobalGUI.ParamDirty)
+            Main.cmdParamNew.PerformClick()
+            Assert.NotEqual(sState, EditorState())
+            If fromFile Then
+                Main.OpenParameterFile(sName)
+            Else
+                WithDialog(Of Daemon.frmChooseParamSetLabel)(Sub(f)
+                                                                 f.cboParamSetOpen.SelectedItem = "trip"
+                                                                 f.cmdOK.PerformClick()
+                                                             End Sub, AddressOf Main.cmdParamOpen.PerformClick)
+            End If
+            Assert.Equal(sName, Main.lblParamPfile.Text)
+            Assert.Equal(sState, EditorState())
+        Finally
+            Utilities.g_bparametersFromFile = True
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub DatabasesDialogMovesADatabaseIntoTheSet()
+        WithDialog(Of Daemon.frmDatabases)(Sub(f)
+                                               f.lstAvailableDB.SelectedItem = "     contaminants"
+                                               f.cmdAvailable2Selected.PerformClick()
+                                               f.cmdOK.PerformClick()
+                                           End Sub, AddressOf Main.cmdParamDB.PerformClick)
+        Assert.Equal({"contaminants"}, Main.lstParamDB.Items.Cast(Of String))
+        Assert.True(Daemon.modGlobalGUI.ParamDirty)
+    End Sub
+
+    <Fact>
+    Public Sub DatabasesDialogRefusesASecondDatabaseBeforeServer23()
+        Main.lstParamDB.Items.Add("SwissProt")
+        Dim sVersion As String = Daemon.modGlobalGUI.ServerVersion
+        Daemon.modGlobalGUI.ServerVersion = "2.2"
+        Dim bOk As Boolean = True
+        Try
+            WithDialog(Of Daemon.frmDatabases)(Sub(f)
+                                                   f.lstAvailableDB.SelectedItem = "     contaminants"
+                                                   f.cmdAvailable2Selected.PerformClick()
+                                                   bOk = f.cmdOK.Enabled
+                                                   f.cmdCancel.PerformClick()
+                                               End Sub, AddressOf Main.cmdParamDB.PerformClick)
+        Finally
+            Daemon.modGlobalGUI.ServerVersion = sVersion
+        End Try
+        Assert.False(bOk)
+        Assert.Equal({"SwissProt"}, Main.lstParamDB.Items.Cast(Of String))
+    End Sub
+
+    <Fact>
+    Public Sub ModificationsDialogSetsFixedAndVariableMods()
+        WithDialog(Of Daemon.frmModifications)(Sub(f)
+                                                   f.lstAllMods.SelectedItem = "Carbamidomethyl (C)"
+                                                   f.cmdAll2Fixed.PerformClick()
+                                                   f.lstAllMods.SelectedItem = "Phospho (ST)"
+                                                   f.cmdAll2Variable.PerformClick()
+                                                   f.cmdOK.PerformClick()
+                                               End Sub, AddressOf Main.cmdParamMODS.PerformClick)
+        Assert.Equal({"Carbamidomethyl (C)"}, Main.lstParamMODS.Items.Cast(Of String))
+        Assert.Equal({"Phospho (ST)"}, Main.lstParamIT_MODS.Items.Cast(Of String))
+        Assert.True(Daemon.modGlobalGUI.ParamDirty)
+    End Sub
+End Class

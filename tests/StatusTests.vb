@@ -1,0 +1,220 @@
+Imports System.Threading
+Imports System.Windows.Forms
+Imports MascotDataAccess
+Imports MascotLib
+
+''' <summary>
+''' The GUI with its engine and the search-server stand-in, started once for the Status and Event Log tests.
+''' </summary>
+Public Class StatusFixture
+    Implements IDisposable
+    Public Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "status_tests")
+    Public ReadOnly Conn As String = $"data source='{Path.Combine(Dir, "TaskDB.vdb5")}'"
+    Friend ReadOnly Main As Daemon.frmMain
+    Private ReadOnly Server, Engine As Process
+
+    Public Sub New()
+        If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
+        Directory.CreateDirectory(Dir)
+        Const Ns As String = "http://www.quasanix.com/xmlns/schema/daemon_di_utils_1"
+        File.WriteAllText(Path.Combine(Dir, "daemon_di_utils.xml"), $"<utilities xmlns=""{Ns}""/>")
+        File.WriteAllText(Path.Combine(Dir, "daemon_di_utils_1.xsd"), $"<xs:schema xmlns:xs=""http://www.w3.org/2001/XMLSchema"" targetNamespace=""{Ns}"" elementFormDefault=""qualified""><xs:element name=""utilities""/></xs:schema>")
+        File.WriteAllText(Path.Combine(Dir, "search.par"), "SEARCH=MIS" & vbCrLf & "DB=SwissProt" & vbCrLf & "FORMAT=Mascot generic" & vbCrLf)
+        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
+            Dim kv() As String = {"OdbcDbEngine", "5", "OdbcDbDatabase", Path.Combine(Dir, "TaskDB.vdb5"), "BaseUrl", "http://127.0.0.1:18093/mascot/cgi/",
+                "AppDataPath", Dir, "PeakListRoot", Path.Combine(Dir, "MGF"), "ParametersFromFile", "1", "TaskCheckInterval", "1", "TimerTick", "1", "NoDataDelay", "1", "LockedOutDelay", "1"}
+            For i = 0 To kv.Length - 1 Step 2
+                p.SetValue(kv(i), kv(i + 1))
+            Next
+        End Using
+        Using p As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", True)
+            p.SetValue("AppDataPath", Dir)
+        End Using
+        Server = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "SearchServer.exe")}"" 18093") With {.UseShellExecute = False})
+        ' the task database and this test's engine, up before the start blips it
+        Using db As New MascotDBConnection(Conn, 5)
+            Service.modGlobal.UpdateDbCreateNewTables(db.GetMascotDB(), 5)
+            db.SetDBVersion(MascotDBConnection.CurrentDBVersion)
+        End Using
+        Engine = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "MascotDaemonEngine.exe")}"" -debug") With {.UseShellExecute = False, .WorkingDirectory = AppContext.BaseDirectory})
+        For i = 1 To 100
+            If File.Exists(Path.Combine(Dir, "Mascot_Daemon_Event_Log.csv")) AndAlso File.ReadAllText(Path.Combine(Dir, "Mascot_Daemon_Event_Log.csv")).Contains("Start Up") Then Exit For
+            Thread.Sleep(300)
+        Next
+        Main = Daemon.My.MyProject.Forms.frmMain
+        Main.Show()
+        ' the IPC name is machine-wide: the refreshes blip no engine (-debug), this test's engine is reached by its rows
+        Daemon.modGlobal.CmdArgs = {"MascotDaemon.exe", "-debug"}
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Main.Close()
+        Engine.Kill()
+        Server.Kill()
+    End Sub
+End Class
+
+Public Class StatusTests
+    Implements IClassFixture(Of StatusFixture)
+    Private ReadOnly F As StatusFixture
+    Private ReadOnly Main As Daemon.frmMain
+
+    Public Sub New(fixture As StatusFixture)
+        F = fixture
+        Main = fixture.Main
+        Main.tabMain.SelectedIndex = 0
+    End Sub
+
+    ' A task as the engine leaves it once run: task, file and result rows (one per data file)
+    Private Function AddRunTask(label As String, status As String, ParamArray files() As String) As Integer
+        Dim id As Integer
+        Using db As New MascotDBConnection(F.Conn, 5)
+            id = New DaemonTaskTable(db).AddNew(New DaemonTaskRow With {.task_label = label, .task_status = status, .schedule_type = "now",
+                .start_time = Now, .computer_name = Environment.MachineName, .parameter_set = Path.Combine(StatusFixture.Dir, "search.par"),
+                .import_filter = "--- None ---", .user_name = "tester", .action_request = If(status = "new", "Run", Nothing)})
+            For i = 0 To files.Length - 1
+                Dim sFile As String = Path.Combine(StatusFixture.Dir, files(i))
+                File.WriteAllText(sFile, "BEGIN IONS" & vbLf & "PEPMASS=" & (500 + i) & vbLf & "CHARGE=2+" & vbLf & "110.1 20" & vbLf & "END IONS" & vbLf)
+                Call New DaemonFileTable(db, id).AddNew(New DaemonFileRow With {.task_UID = id, .file_name = sFile, .next_action = Now})
+                If status <> "new" Then Call New DaemonResultTable(db).AddNew(New DaemonResultRow With {.task_UID = id, .input_data_file = sFile,
+                    .result_url = $"http://127.0.0.1:18093/mascot/cgi/master_results_2.pl?file=../data/F{id}{i}.dat", .submitted = Now, .returned = Now})
+            Next
+        End Using
+        Return id
+    End Function
+
+    Private Function SelectTask(id As Integer) As TreeNode
+        Main.cmdStatusRefresh.PerformClick()
+        Dim node As TreeNode = Main.tvwStatus.Nodes("root").Nodes("task_" & id)
+        Main.tvwStatus.SelectedNode = node
+        Return node
+    End Function
+
+    ' Runs the action and presses the named button of the dialog it opens
+    Private Shared Sub Answer(button As String, action As Action)
+        Using t As New System.Windows.Forms.Timer With {.Interval = 300}
+            AddHandler t.Tick, Sub()
+                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       Dim b As Button = FindButton(f, button)
+                                       If Not TypeOf f Is Daemon.frmMain And b IsNot Nothing Then t.Stop() : b.PerformClick() : Exit For
+                                   Next
+                               End Sub
+            t.Start()
+            action()
+        End Using
+    End Sub
+
+    Private Shared Function FindButton(c As Control, text As String) As Button
+        If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then Return c
+        For Each child As Control In c.Controls
+            Dim b As Button = FindButton(child, text)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
+    End Function
+
+    Private Function TaskRow(id As Integer) As DaemonTaskRow
+        Using db As New MascotDBConnection(F.Conn, 5)
+            Return New DaemonTaskTable(db).GetTask(id)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub TreeAndListShowTaskAndItsResults()
+        Dim id As Integer = AddRunTask("shown", "completed", "a.mgf", "b.mgf")
+        Dim node As TreeNode = SelectTask(id)
+        Assert.Equal(id & ": shown", node.Text)
+        Assert.Equal({"a.mgf", "b.mgf"}, Main.lvwStatus.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
+        Assert.Contains("master_results_2.pl?file=", Main.lvwStatus.Items(0).SubItems(7).Text)
+        node.Expand()
+        Assert.Equal({"a.mgf", "b.mgf"}, node.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text))
+        Main.tvwStatus.SelectedNode = node.Nodes(0)
+        Dim url As ListViewItem = Main.lvwStatus.Items.Cast(Of ListViewItem).Single(Function(i) i.Text = "result_url")
+        Assert.Equal("Hyperlink", url.SubItems(1).Tag)
+    End Sub
+
+    <Fact>
+    Public Sub PauseOfRunningTaskIsAnsweredByEngine()
+        Dim id As Integer = AddRunTask("to pause", "new", "p1.mgf", "p2.mgf", "p3.mgf", "p4.mgf", "p5.mgf")
+        For i = 1 To 150
+            If TaskRow(id).task_status = "running" Then Exit For
+            Thread.Sleep(200)
+        Next
+        ' the refresh clears the engine's OK to Run; the running task offers Pause
+        SelectTask(id)
+        Assert.True(Main.cmdStatusPause.Enabled)
+        Main.cmdStatusPause.PerformClick()
+        Dim row As DaemonTaskRow = TaskRow(id)
+        Assert.True(row.action_request = "Pause" Or row.action_response = "Pending" Or row.task_status = "paused")
+        For i = 1 To 300
+            If TaskRow(id).task_status = "paused" Then Exit For
+            Thread.Sleep(200)
+        Next
+        Assert.Equal("paused", TaskRow(id).task_status)
+        SelectTask(id)
+        Assert.True(Main.cmdStatusResume.Enabled And Main.cmdStatusCancel.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub CloneCarriesTaskIntoEditor()
+        Dim id As Integer = AddRunTask("original", "completed", "c.mgf")
+        SelectTask(id)
+        Main.cmdStatusClone.PerformClick()
+        Assert.Equal(2, Main.tabMain.SelectedIndex)
+        Assert.Equal("Copy of original", Main.txtTaskLabel.Text)
+        Assert.Equal(Path.Combine(StatusFixture.Dir, "search.par"), Main.txtTaskParam.Text)
+        Assert.Equal({Path.Combine(StatusFixture.Dir, "c.mgf")}, Main.lstTaskFiles.Items.Cast(Of Object).Select(Function(o) o.ToString()))
+    End Sub
+
+    <Fact>
+    Public Sub DeleteRemovesRowsFolderAndNode()
+        Dim id As Integer = AddRunTask("gone", "completed", "d.mgf")
+        Dim folder As String = Path.Combine(StatusFixture.Dir, "MGF", id & " gone")
+        Directory.CreateDirectory(folder)
+        SelectTask(id)
+        Answer("Yes", AddressOf Main.cmdStatusDelete.PerformClick)
+        Assert.Null(TaskRow(id))
+        Using db As New MascotDBConnection(F.Conn, 5)
+            Assert.Equal(0, New DaemonFileTable(db, id).Reload())
+            Assert.Equal(0, New DaemonResultTable(db).LoadResultsForTask(id))
+        End Using
+        Assert.False(Directory.Exists(folder))
+        Assert.Null(Main.tvwStatus.Nodes("root").Nodes("task_" & id))
+    End Sub
+
+    <Fact>
+    Public Sub FilterKeepsOnlyMatchingTasks()
+        Dim keep As Integer = AddRunTask("filter keep", "completed")
+        Dim drop As Integer = AddRunTask("filter drop", "completed")
+        SelectTask(drop)
+        Daemon.modGlobalGUI.g_StatusTreeFilters = New Daemon.modGlobalGUI.StatusTreeFilters With {.active = True, .task_name = "KEEP"}
+        Try
+            Answer("OK", AddressOf Main.cmdStatusFilters.PerformClick)
+            Dim root As TreeNode = Main.tvwStatus.Nodes("root")
+            Assert.Equal({"task_" & keep}, root.Nodes.Cast(Of TreeNode).Select(Function(n) n.Name))
+            Assert.Equal("--- Any ---", Daemon.modGlobalGUI.g_StatusTreeFilters.task_status)
+        Finally
+            Daemon.modGlobalGUI.g_StatusTreeFilters.active = False
+        End Try
+        Main.cmdStatusRefresh.PerformClick()
+        Assert.NotNull(Main.tvwStatus.Nodes("root").Nodes("task_" & drop))
+    End Sub
+
+    <Fact>
+    Public Sub EventLogLineOfEachCategoryShowsItsImage()
+        ' written as the GUI logs (DisplayError), read back by the refresh
+        Dim log As MascotLog = Utilities.g_Log
+        Dim levels() As MascotLog.eEventLevel = {MascotLog.eEventLevel.eInformation, MascotLog.eEventLevel.eWarning, MascotLog.eEventLevel.eError}
+        For Each level In levels
+            log.AddEvent(level, 7, "log test", "e.mgf", "message " & level.ToString())
+        Next
+        Main.cmdStatusRefresh.PerformClick()
+        Dim keys() As String = {"event", "warning", "error"}
+        For k = 0 To 2
+            Dim sMessage As String = "message " & levels(k).ToString()
+            Dim item As ListViewItem = Main.lvwEvent.Items.Cast(Of ListViewItem).Last(Function(i) i.SubItems(5).Text = sMessage)
+            Assert.Equal(keys(k), item.ImageKey)
+            Assert.Equal({"7", "log test", "e.mgf"}, {item.SubItems(2).Text, item.SubItems(3).Text, item.SubItems(4).Text})
+        Next
+    End Sub
+End Class
