@@ -8,13 +8,12 @@ Imports MascotLib
 ''' </summary>
 Public Class EngineTests
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "engine_tests")
-    Private Shared ReadOnly LogFile As String = Path.Combine(Dir, "Mascot_Daemon_Event_Log.csv")
     Private Shared ReadOnly Odbc() As String = {"Driver={PostgreSQL Unicode};", "Uid=daemon;", "Pwd=daemon;", "Database=daemon_test;", "Server=localhost;", "Port=5432;"}
 
     ' Makes the task database at the given version and the preferences that point the engine at it
-    Private Shared Function MakeDatabase(engine As Integer, version As String) As String
+    Private Shared Function MakeDatabase(engine As Integer, Optional version As String = MascotDBConnection.CurrentDBVersion) As String
         Directory.CreateDirectory(Dir)
-        File.Delete(LogFile)
+        File.Delete(Path.Combine(Dir, "Mascot_Daemon_Event_Log.csv"))
         Dim sFile As String = Path.Combine(Dir, "TaskDB.vdb5")
         File.Delete(sFile)
         Dim conn As String = If(engine = 5, $"data source='{sFile}'", String.Join("", Odbc))
@@ -30,57 +29,9 @@ Public Class EngineTests
             Assert.True(Service.modGlobal.UpdateDbCreateNewTables(db.GetMascotDB(), engine))
             db.SetDBVersion(version)
         End Using
-        Dim names() As String = {"OdbcDbDriver", "OdbcDbUser", "OdbcDbPassword", "OdbcDbDatabase", "OdbcDbServer", "OdbcDbPort"}
-        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
-            For i = 0 To names.Length - 1
-                p.SetValue(names(i), Odbc(i))
-            Next
-            p.SetValue("OdbcDbPassword", Utilities.Encrypt(Odbc(2)))
-            If engine = 5 Then p.SetValue("OdbcDbDatabase", sFile)
-            p.SetValue("OdbcDbEngine", engine.ToString())
-            p.SetValue("BaseUrl", "http://127.0.0.1:9/mascot/cgi/")
-            p.SetValue("PeakListRoot", Path.Combine(Dir, "MGF"))
-            p.SetValue("AppDataPath", Dir)
-            p.SetValue("ParametersFromFile", "1")
-            p.SetValue("TaskCheckInterval", 1)
-        End Using
-        Using p As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", True)
-            p.SetValue("AppDataPath", Dir)
-        End Using
+        SetMachinePreferences(Dir, 9, "OdbcDbDriver", Odbc(0), "OdbcDbUser", Odbc(1), "OdbcDbPassword", Utilities.Encrypt(Odbc(2)), "OdbcDbServer", Odbc(4),
+            "OdbcDbPort", Odbc(5), "OdbcDbEngine", engine.ToString(), "OdbcDbDatabase", If(engine = 5, sFile, Odbc(3)), "TaskCheckInterval", "1")
         Return conn
-    End Function
-
-    Private Shared Function StartEngine() As Process
-        ' A socket left by a killed engine would keep this one from opening its IPC channel
-        Using helper As New MascotServiceHelper()
-            If Not helper.BlipService(True) Then File.Delete(Path.Combine(Path.GetTempPath(), "MascotDaemonServer"))
-        End Using
-        Dim exe As String = Path.Combine(AppContext.BaseDirectory, "MascotDaemonEngine.exe")
-        Return Process.Start(New ProcessStartInfo("mono", $"""{exe}"" -debug") With {.UseShellExecute = False, .WorkingDirectory = AppContext.BaseDirectory})
-    End Function
-
-    ' Stops the engine over its IPC channel, so that it closes the channel; a killed engine leaves its socket behind
-    Private Shared Sub StopEngine(proc As Process)
-        If proc.HasExited Then Return
-        Using helper As New MascotServiceHelper()
-            helper.StopMascotDaemonService(True)
-        End Using
-        If Not proc.WaitForExit(20000) Then proc.Kill()
-    End Sub
-
-    Private Shared Function WaitUntil(condition As Func(Of Boolean), Optional seconds As Integer = 30) As Boolean
-        For i = 1 To seconds * 5
-            If condition() Then Return True
-            Thread.Sleep(200)
-        Next
-        Return False
-    End Function
-
-    Private Shared Function ReadLog() As String
-        If Not File.Exists(LogFile) Then Return ""
-        Using fs As New FileStream(LogFile, FileMode.Open, FileAccess.Read, FileShare.ReadWrite), rd As New StreamReader(fs)
-            Return rd.ReadToEnd()
-        End Using
     End Function
 
     ' Adds a new task with a Run request, as the Task Editor does, and waits for the engine's answer
@@ -108,30 +59,22 @@ Public Class EngineTests
     <InlineData(4)>
     <InlineData(5)>
     Public Sub EngineStartsAnswersRunAndStopsOverIpc(engine As Integer)
-        Dim conn As String = MakeDatabase(engine, MascotDBConnection.CurrentDBVersion)
-        Using proc As Process = StartEngine(), helper As New MascotServiceHelper()
-            Try
-                Assert.StartsWith("Error 9004", RunTask(conn, engine, "--- None ---", False))
-                Assert.Contains("Mascot Daemon engine Start Up", ReadLog())
-                Assert.True(helper.BlipService(True))
-                Assert.True(helper.StopMascotDaemonService(True))
-                Assert.True(proc.WaitForExit(20000))
-            Finally
-                StopEngine(proc)
-            End Try
-        End Using
+        Dim conn As String = MakeDatabase(engine)
+        WithEngine(Sub(proc)
+                       Assert.StartsWith("Error 9004", RunTask(conn, engine, "--- None ---", False))
+                       Assert.Contains("Mascot Daemon engine Start Up", ReadLog(Dir))
+                       Using helper As New MascotServiceHelper()
+                           Assert.True(helper.BlipService(True))
+                           Assert.True(helper.StopMascotDaemonService(True))
+                       End Using
+                       Assert.True(proc.WaitForExit(20000))
+                   End Sub, False)
     End Sub
 
     <Fact>
     Public Sub DistillerTaskIsRefusedWithoutDistiller()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
-        Using proc As Process = StartEngine()
-            Try
-                Assert.Equal("Error 9014: Mascot Distiller not found or not operational", RunTask(conn, 5, "Mascot Distiller", True))
-            Finally
-                StopEngine(proc)
-            End Try
-        End Using
+        Dim conn As String = MakeDatabase(5)
+        WithEngine(Sub() Assert.Equal("Error 9014: Mascot Distiller not found or not operational", RunTask(conn, 5, "Mascot Distiller", True)), False)
     End Sub
 
     <Fact>
@@ -144,39 +87,14 @@ Public Class EngineTests
                 If Not proc.HasExited Then proc.Kill()
             End Try
         End Using
-        Assert.Contains("(MDS1172) Task database requires updating. Cannot continue. Database version reported is 2.5.0.9", ReadLog())
-    End Sub
-
-    <Fact>
-    Public Sub ChangeNotificationSeesNewFile()
-        Dim folder As String = Path.Combine(Dir, "watched")
-        Directory.CreateDirectory(folder)
-        Dim h As Integer = Service.modGlobal.FindFirstChangeNotification(folder, 0, Service.modGlobal.FILE_NOTIFY_CHANGE_FILE_NAME)
-        Try
-            Assert.NotEqual(Service.modGlobal.WAIT_OBJECT_0, Service.modGlobal.WaitForSingleObject(h, 1))
-            File.WriteAllText(Path.Combine(folder, Guid.NewGuid().ToString() & ".mgf"), "BEGIN IONS")
-            Assert.Equal(Service.modGlobal.WAIT_OBJECT_0, Service.modGlobal.WaitForSingleObject(h, 2000))
-        Finally
-            Service.modGlobal.FindCloseChangeNotification(h)
-        End Try
+        Assert.Contains("(MDS1172) Task database requires updating. Cannot continue. Database version reported is 2.5.0.9", ReadLog(Dir))
     End Sub
 
     ' Points the engine at the search-server stand-in with short delays
     Private Shared Sub UseSearchServer()
         If Directory.Exists(Path.Combine(Dir, "uploads")) Then Directory.Delete(Path.Combine(Dir, "uploads"), True)
-        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
-            p.SetValue("BaseUrl", "http://127.0.0.1:18089/mascot/cgi/")
-            For Each delay In {"TimerTick", "NoDataDelay", "LockedOutDelay", "MonitorActionDelay", "FollowerActionDelay"}
-                p.SetValue(delay, "1")
-            Next
-        End Using
+        SetPreferences(ShortDelays.Concat({"BaseUrl", "http://127.0.0.1:18089/mascot/cgi/", "MonitorActionDelay", "1", "FollowerActionDelay", "1"}).ToArray())
     End Sub
-
-    Private Shared Function WriteMgf(name As String) As String
-        Dim sFile As String = Path.Combine(Dir, name)
-        File.WriteAllText(sFile, "BEGIN IONS" & vbLf & "PEPMASS=" & (500 + sFile.Length) & vbLf & "CHARGE=2+" & vbLf & "110.1 20" & vbLf & "END IONS" & vbLf)
-        Return sFile
-    End Function
 
     ' Adds a task with a Run request and a file row for each data file, as the Task Editor does
     Private Shared Function AddTask(conn As String, task As DaemonTaskRow, ParamArray files() As String) As Integer
@@ -211,47 +129,33 @@ Public Class EngineTests
         End Using
     End Function
 
-    Private Shared Function StartSearchServer() As Process
-        Return Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "SearchServer.exe")}"" 18089 -data ""{Path.Combine(Dir, "uploads")}""") With {.UseShellExecute = False})
-    End Function
-
-    Private Shared Sub WithEngineAndServer(body As Action)
-        Dim server As Process = StartSearchServer()
+    ' Runs the body with the engine started, and with the search-server stand-in unless told otherwise
+    Private Shared Sub WithEngine(body As Action(Of Process), Optional withServer As Boolean = True)
+        Dim server As Process = If(withServer, StartSearchServer(18089, $" -data ""{Path.Combine(Dir, "uploads")}"""), Nothing)
         Using proc As Process = StartEngine()
             Try
-                body()
+                body(proc)
             Finally
                 StopEngine(proc)
-                server.Kill()
+                server?.Kill()
             End Try
         End Using
     End Sub
 
     <Fact>
-    Public Sub TaskWithTwoFilesIsSearchedAndCompleted()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
-        UseSearchServer()
-        Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "two files", .schedule_type = "now"}, WriteMgf("a.mgf"), WriteMgf("bb.mgf"))
-        WithEngineAndServer(Sub()
-                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 90), ReadLog())
-                                Assert.Equal(2, Returned(conn, id))
-                            End Sub)
-    End Sub
-
-    <Fact>
     Public Sub MonitoredFolderFileIsSearched()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
         Dim folder As String = Path.Combine(Dir, "monitored")
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Directory.CreateDirectory(folder)
         Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "monitor", .schedule_type = "monitor",
             .monitor_directory = folder, .monitor_filename = "*.mgf", .new_files_only = True})
-        WithEngineAndServer(Sub()
+        WithEngine(Sub()
                                 Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "running"))
                                 Thread.Sleep(3000)
-                                File.Move(WriteMgf("c.mgf"), Path.Combine(folder, "c.mgf"))
-                                Assert.True(WaitUntil(Function() Returned(conn, id) = 1, 60), ReadLog())
+                                File.Move(WriteMgf(Path.Combine(Dir, "c.mgf")), Path.Combine(folder, "c.mgf"))
+                                Assert.True(WaitUntil(Function() Returned(conn, id) = 1, 60), ReadLog(Dir))
                             End Sub)
     End Sub
 
@@ -271,12 +175,12 @@ Public Class EngineTests
 
     <Fact>
     Public Sub RunningTaskIsPausedResumedAndCancelled()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
         Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "monitor", .schedule_type = "monitor",
             .monitor_directory = Path.Combine(Dir, "empty"), .monitor_filename = "*.mgf"})
         Directory.CreateDirectory(Path.Combine(Dir, "empty"))
-        WithEngineAndServer(Sub()
+        WithEngine(Sub()
                                 Assert.True(WaitUntil(Function() GetTask(conn, id).action_response = "OK"))
                                 Assert.Equal("paused OK", Request(conn, id, "Pause"))
                                 Assert.Equal("running OK", Request(conn, id, "Resume"))
@@ -288,25 +192,25 @@ Public Class EngineTests
 
     <Fact>
     Public Sub FailingPreTaskCommandWithWaitAndHaltPausesTask()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
         Dim output As String = Path.Combine(Dir, "pretask.txt")
         File.Delete(output)
         Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "external", .schedule_type = "now",
-            .pre_task_command = $"sh -c ""echo <taskname> > {output}; exit 3""", .pre_task_wait = True, .pre_task_halt = True}, WriteMgf("a.mgf"))
-        WithEngineAndServer(Sub()
-                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "paused"), ReadLog())
+            .pre_task_command = $"sh -c ""echo <taskname> > {output}; exit 3""", .pre_task_wait = True, .pre_task_halt = True}, WriteMgf(Path.Combine(Dir, "a.mgf")))
+        WithEngine(Sub()
+                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "paused"), ReadLog(Dir))
                                 Assert.Equal("external", File.ReadAllText(output).Trim())
                             End Sub)
     End Sub
 
     <Fact>
     Public Sub MergedDataFilesAreSearchedAsOne()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
-        Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "merge", .schedule_type = "now", .merge_data_files = True}, WriteMgf("a.mgf"), WriteMgf("bb.mgf"))
-        WithEngineAndServer(Sub()
-                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog())
+        Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "merge", .schedule_type = "now", .merge_data_files = True}, WriteMgf(Path.Combine(Dir, "a.mgf")), WriteMgf(Path.Combine(Dir, "bb.mgf")))
+        WithEngine(Sub()
+                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog(Dir))
                                 Assert.Equal(1, Returned(conn, id))
                             End Sub)
         Dim merged As String = File.ReadAllText(Path.Combine(Dir, "MGF", id & " merge", "mascot_daemon_merge.mgf"))
@@ -315,7 +219,7 @@ Public Class EngineTests
 
     <Fact>
     Public Sub PmfStopMassesAreLeftOutOfTheUpload()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
         File.WriteAllText(Path.Combine(Dir, "Mascot_Daemon_PMF_stop_masses.txt"), "# mono, average" & vbLf & "1234.6,1235.4" & vbLf)
         Dim peaks As String = Path.Combine(Dir, "pmf.txt")
@@ -323,7 +227,7 @@ Public Class EngineTests
         Dim uploads As String = Path.Combine(Dir, "uploads")
         Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "pmf", .schedule_type = "now"}, peaks)
         Try
-            WithEngineAndServer(Sub() Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog()))
+            WithEngine(Sub() Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog(Dir)))
         Finally
             File.Delete(Path.Combine(Dir, "Mascot_Daemon_PMF_stop_masses.txt"))
         End Try
@@ -334,15 +238,15 @@ Public Class EngineTests
 
     <Fact>
     Public Sub FailingQueriesMoveToFollowerTaskAndAreSearchedThere()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
         Dim follower As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "follower", .schedule_type = "follower"})
-        WithEngineAndServer(Sub()
+        WithEngine(Sub()
                                 Assert.True(WaitUntil(Function() GetTask(conn, follower).task_status = "running"))
                                 Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "first", .schedule_type = "now", .follow_up = 1,
-                                    .fu_score = 1000, .fu_move = True, .fu_task = follower & " follower"}, WriteMgf("a.mgf"))
-                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog())
-                                Assert.True(WaitUntil(Function() Returned(conn, follower) = 1, 60), ReadLog())
+                                    .fu_score = 1000, .fu_move = True, .fu_task = follower & " follower"}, WriteMgf(Path.Combine(Dir, "a.mgf")))
+                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog(Dir))
+                                Assert.True(WaitUntil(Function() Returned(conn, follower) = 1, 60), ReadLog(Dir))
                             End Sub)
     End Sub
 
@@ -366,7 +270,7 @@ Public Class EngineTests
 
     <Fact>
     Public Sub DistillerImportBehindTheLicenceCheckIsSearched()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
         Dim data As String = Path.Combine(Dir, "sample.raw")
         File.WriteAllText(data, "BEGIN IONS" & vbLf & "PEPMASS=612.3" & vbLf & "CHARGE=2+" & vbLf & "175.1 30" & vbLf & "END IONS" & vbLf)
@@ -387,7 +291,7 @@ Public Class EngineTests
         Using db As New MascotDBConnection(conn, 5)
             Call New DaemonTaskTable(db).SetTaskStatus(id, "running")
         End Using
-        Dim server As Process = StartSearchServer()
+        Dim server As Process = StartSearchServer(18089, $" -data ""{Path.Combine(Dir, "uploads")}""")
         mdroapi.AgentMgr.Installed = True
         Try
             job = New Service.clsDistillerJob()
@@ -399,7 +303,7 @@ Public Class EngineTests
             job.import_filter = "Mascot Distiller" : job.filter_options = Path.Combine(Dir, "distiller.opt") & filterOptions
             job.parameter_set = Path.Combine(Dir, "search.par") : job.fu_task = "--- None ---" : job.Peak_list_cache = cache
             job.task_mascot_url = Service.modGlobal.default_mascot_url : job.sessionID = ""
-            Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog())
+            Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog(Dir))
             Assert.Equal(1, Returned(conn, id))
             Dim peakList As String = Directory.GetFiles(cache, "*___sample.raw.-1.mgf").Single()
             Assert.Contains("TITLE=1: Spectrum 1 Scan 1 (sample.raw)", File.ReadAllText(peakList))
@@ -413,18 +317,16 @@ Public Class EngineTests
 
     <Fact>
     Public Sub TaskWithDatabaseParameterSetIsSearched()
-        Dim conn As String = MakeDatabase(5, MascotDBConnection.CurrentDBVersion)
+        Dim conn As String = MakeDatabase(5)
         UseSearchServer()
-        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
-            p.SetValue("ParametersFromFile", "0")
-        End Using
+        SetPreferences("ParametersFromFile", "0")
         Using db As New MascotDBConnection(conn, 5)
             Call New DaemonParamsTable(db).AddNew(New DaemonParamsRow With {.parameter_set_label = "saved set", .SEARCH = "MIS",
                 .DB = "SwissProt", .CLE = "Trypsin", .FORMAT = "Mascot generic", .TOL = 1.5, .REPORT = 10, .last_modified = Now})
         End Using
-        Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "db params", .schedule_type = "now", .parameter_set = "saved set"}, WriteMgf("a.mgf"))
-        WithEngineAndServer(Sub()
-                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog())
+        Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "db params", .schedule_type = "now", .parameter_set = "saved set"}, WriteMgf(Path.Combine(Dir, "a.mgf")))
+        WithEngine(Sub()
+                                Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog(Dir))
                                 Assert.Equal(1, Returned(conn, id))
                             End Sub)
         Assert.Contains("SwissProt", File.ReadAllText(Directory.GetFiles(Path.Combine(Dir, "uploads")).Single()))

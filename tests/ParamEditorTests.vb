@@ -12,33 +12,18 @@ Public Class ParamEditorFixture
     Private ReadOnly Server As Process
 
     Public Sub New()
-        If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
-        Directory.CreateDirectory(Dir)
-        For Each sFile In {"daemon_di_utils.xml", "daemon_di_utils_1.xsd"}
-            File.Copy(Path.Combine(AppContext.BaseDirectory, sFile), Path.Combine(Dir, sFile))
-        Next
-        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
-            For Each kv As String() In {"OdbcDbEngine|5", "OdbcDbDatabase|" & Path.Combine(Dir, "TaskDB.vdb5"), "BaseUrl|http://127.0.0.1:18296/mascot/cgi/", "AppDataPath|" & Dir,
-                                        "PeakListRoot|" & Path.Combine(Dir, "MGF"), "ParametersFromFile|1", "ShowAllMods|0"}.Select(Function(s) s.Split("|"c))
-                p.SetValue(kv(0), kv(1))
-            Next
-        End Using
-        Using p As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", True)
-            p.SetValue("AppDataPath", Dir)
-        End Using
-        Server = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "SearchServer.exe")}"" 18296") With {.UseShellExecute = False})
+        FreshDir(Dir, True)
+        SetMachinePreferences(Dir, 18296, "ShowAllMods", "0")
+        Server = StartSearchServer(18296)
         Thread.Sleep(2000)
-        Main = Daemon.My.MyProject.Forms.frmMain
-        Main.Show()
+        Main = ShowMain()
         Main.tabMain.SelectedIndex = 3
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Daemon.modGlobalGUI.ParamDirty = False
         Main.Close()
-        Using helper As New MascotServiceHelper
-            If helper.BlipService(True) Then helper.StopMascotDaemonService(True)
-        End Using
+        StopGuiEngine(0)
         Server.Kill()
     End Sub
 End Class
@@ -55,14 +40,11 @@ Public Class ParamEditorTests
 
     ' Runs open (which shows a dialog of type T) while act works the dialog
     Private Shared Sub WithDialog(Of T As Form)(act As Action(Of T), open As Action)
-        Using tm As New Windows.Forms.Timer With {.Interval = 200}
-            AddHandler tm.Tick, Sub()
-                                    Dim f As T = Application.OpenForms.OfType(Of T).FirstOrDefault()
-                                    If f IsNot Nothing AndAlso f.Visible Then tm.Stop() : act(f)
-                                End Sub
-            tm.Start()
-            open()
-        End Using
+        WhileDialogs(open, Function(f)
+                               If TypeOf f IsNot T Then Return False
+                               act(f)
+                               Return True
+                           End Function)
     End Sub
 
     Private Function EditorState() As String

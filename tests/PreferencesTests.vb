@@ -11,10 +11,7 @@ Public Class PreferencesTests
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "prefs_tests")
 
     Public Sub New()
-        Directory.CreateDirectory(Dir)
-        For Each sFile In {"daemon_di_utils.xml", "daemon_di_utils_1.xsd"}
-            File.Copy(Path.Combine(AppContext.BaseDirectory, sFile), Path.Combine(Dir, sFile), True)
-        Next
+        FreshDir(Dir, True)
         modGlobal.myAppDataPath = Dir
         modGlobalGUI.oUtilXmlAccess = Nothing
         modGlobalGUI.StillStartingUp = False
@@ -31,24 +28,14 @@ Public Class PreferencesTests
 
     ' Runs the action, answering each dialog it opens: a file name where one is asked for, then OK or Open
     Private Shared Sub Answer(sFile As String, action As Action)
-        Using t As New Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If TypeOf f Is frmMain Or TypeOf f Is frmPreferences Or Not f.Visible Then Continue For
-                                       For Each c In Controls(f).OfType(Of ComboBox).Where(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
-                                           c.Text = sFile
-                                       Next
-                                       Controls(f).OfType(Of Button).FirstOrDefault(Function(b) b.Text.Replace("&", "") = "OK" Or b.Text.Replace("&", "") = "Open")?.PerformClick()
-                                   Next
-                               End Sub
-            t.Start()
-            action()
-        End Using
+        WhileDialogs(action, Function(f)
+                                 For Each c In AllControls(f).OfType(Of ComboBox).Where(Function(x) x.DropDownStyle = ComboBoxStyle.DropDown)
+                                     c.Text = sFile
+                                 Next
+                                 Press(f, "OK", "Open")
+                                 Return False
+                             End Function)
     End Sub
-
-    Private Shared Function Controls(c As Control) As IEnumerable(Of Control)
-        Return c.Controls.Cast(Of Control).SelectMany(Function(x) {x}.Concat(Controls(x)))
-    End Function
 
     <Fact>
     Public Sub SavedPreferencesAreLoadedBackByDialogAndEngine()

@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports System.Windows.Forms
 Imports MascotDataAccess
 Imports MascotLib
@@ -14,42 +13,25 @@ Public Class StatusFixture
     Private ReadOnly Server, Engine As Process
 
     Public Sub New()
-        If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
-        Directory.CreateDirectory(Dir)
-        Const Ns As String = "http://www.quasanix.com/xmlns/schema/daemon_di_utils_1"
-        File.WriteAllText(Path.Combine(Dir, "daemon_di_utils.xml"), $"<utilities xmlns=""{Ns}""/>")
-        File.WriteAllText(Path.Combine(Dir, "daemon_di_utils_1.xsd"), $"<xs:schema xmlns:xs=""http://www.w3.org/2001/XMLSchema"" targetNamespace=""{Ns}"" elementFormDefault=""qualified""><xs:element name=""utilities""/></xs:schema>")
+        FreshDir(Dir)
         File.WriteAllText(Path.Combine(Dir, "search.par"), "SEARCH=MIS" & vbCrLf & "DB=SwissProt" & vbCrLf & "FORMAT=Mascot generic" & vbCrLf)
-        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
-            Dim kv() As String = {"OdbcDbEngine", "5", "OdbcDbDatabase", Path.Combine(Dir, "TaskDB.vdb5"), "BaseUrl", "http://127.0.0.1:18093/mascot/cgi/",
-                "AppDataPath", Dir, "PeakListRoot", Path.Combine(Dir, "MGF"), "ParametersFromFile", "1", "TaskCheckInterval", "1", "TimerTick", "1", "NoDataDelay", "1", "LockedOutDelay", "1"}
-            For i = 0 To kv.Length - 1 Step 2
-                p.SetValue(kv(i), kv(i + 1))
-            Next
-        End Using
-        Using p As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", True)
-            p.SetValue("AppDataPath", Dir)
-        End Using
-        Server = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "SearchServer.exe")}"" 18093") With {.UseShellExecute = False})
+        SetMachinePreferences(Dir, 18093, ShortDelays)
+        Server = StartSearchServer(18093)
         ' the task database and this test's engine, up before the start blips it
         Using db As New MascotDBConnection(Conn, 5)
             Service.modGlobal.UpdateDbCreateNewTables(db.GetMascotDB(), 5)
             db.SetDBVersion(MascotDBConnection.CurrentDBVersion)
         End Using
-        Engine = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "MascotDaemonEngine.exe")}"" -debug") With {.UseShellExecute = False, .WorkingDirectory = AppContext.BaseDirectory})
-        For i = 1 To 100
-            If File.Exists(Path.Combine(Dir, "Mascot_Daemon_Event_Log.csv")) AndAlso File.ReadAllText(Path.Combine(Dir, "Mascot_Daemon_Event_Log.csv")).Contains("Start Up") Then Exit For
-            Thread.Sleep(300)
-        Next
-        Main = Daemon.My.MyProject.Forms.frmMain
-        Main.Show()
+        Engine = StartEngine()
+        WaitUntil(Function() ReadLog(Dir).Contains("Start Up"))
+        Main = ShowMain()
         ' the IPC name is machine-wide: the refreshes blip no engine (-debug), this test's engine is reached by its rows
         Daemon.modGlobal.CmdArgs = {"MascotDaemon.exe", "-debug"}
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Main.Close()
-        Engine.Kill()
+        StopEngine(Engine)
         Server.Kill()
     End Sub
 End Class
@@ -74,8 +56,7 @@ Public Class StatusTests
                 .import_filter = "--- None ---", .user_name = "tester", .action_request = If(status = "new", "Run", Nothing)})
             For i = 0 To files.Length - 1
                 Dim sFile As String = Path.Combine(StatusFixture.Dir, files(i))
-                File.WriteAllText(sFile, "BEGIN IONS" & vbLf & "PEPMASS=" & (500 + i) & vbLf & "CHARGE=2+" & vbLf & "110.1 20" & vbLf & "END IONS" & vbLf)
-                Call New DaemonFileTable(db, id).AddNew(New DaemonFileRow With {.task_UID = id, .file_name = sFile, .next_action = Now})
+                Call New DaemonFileTable(db, id).AddNew(New DaemonFileRow With {.task_UID = id, .file_name = WriteMgf(sFile, 500 + i), .next_action = Now})
                 If status <> "new" Then Call New DaemonResultTable(db).AddNew(New DaemonResultRow With {.task_UID = id, .input_data_file = sFile,
                     .result_url = $"http://127.0.0.1:18093/mascot/cgi/master_results_2.pl?file=../data/F{id}{i}.dat", .submitted = Now, .returned = Now})
             Next
@@ -88,29 +69,6 @@ Public Class StatusTests
         Dim node As TreeNode = Main.tvwStatus.Nodes("root").Nodes("task_" & id)
         Main.tvwStatus.SelectedNode = node
         Return node
-    End Function
-
-    ' Runs the action and presses the named button of the dialog it opens
-    Private Shared Sub Answer(button As String, action As Action)
-        Using t As New System.Windows.Forms.Timer With {.Interval = 300}
-            AddHandler t.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       Dim b As Button = FindButton(f, button)
-                                       If Not TypeOf f Is Daemon.frmMain And b IsNot Nothing Then t.Stop() : b.PerformClick() : Exit For
-                                   Next
-                               End Sub
-            t.Start()
-            action()
-        End Using
-    End Sub
-
-    Private Shared Function FindButton(c As Control, text As String) As Button
-        If TypeOf c Is Button AndAlso c.Text.Replace("&", "") = text Then Return c
-        For Each child As Control In c.Controls
-            Dim b As Button = FindButton(child, text)
-            If b IsNot Nothing Then Return b
-        Next
-        Return Nothing
     End Function
 
     Private Function TaskRow(id As Integer) As DaemonTaskRow
@@ -136,20 +94,14 @@ Public Class StatusTests
     <Fact>
     Public Sub PauseOfRunningTaskIsAnsweredByEngine()
         Dim id As Integer = AddRunTask("to pause", "new", "p1.mgf", "p2.mgf", "p3.mgf", "p4.mgf", "p5.mgf")
-        For i = 1 To 150
-            If TaskRow(id).task_status = "running" Then Exit For
-            Thread.Sleep(200)
-        Next
+        WaitUntil(Function() TaskRow(id).task_status = "running")
         ' the refresh clears the engine's OK to Run; the running task offers Pause
         SelectTask(id)
         Assert.True(Main.cmdStatusPause.Enabled)
         Main.cmdStatusPause.PerformClick()
         Dim row As DaemonTaskRow = TaskRow(id)
         Assert.True(row.action_request = "Pause" Or row.action_response = "Pending" Or row.task_status = "paused")
-        For i = 1 To 300
-            If TaskRow(id).task_status = "paused" Then Exit For
-            Thread.Sleep(200)
-        Next
+        WaitUntil(Function() TaskRow(id).task_status = "paused", 60)
         Assert.Equal("paused", TaskRow(id).task_status)
         SelectTask(id)
         Assert.True(Main.cmdStatusResume.Enabled And Main.cmdStatusCancel.Enabled)
@@ -172,7 +124,7 @@ Public Class StatusTests
         Dim folder As String = Path.Combine(StatusFixture.Dir, "MGF", id & " gone")
         Directory.CreateDirectory(folder)
         SelectTask(id)
-        Answer("Yes", AddressOf Main.cmdStatusDelete.PerformClick)
+        WhileDialogs(AddressOf Main.cmdStatusDelete.PerformClick, Function(f) Press(f, "Yes"))
         Assert.Null(TaskRow(id))
         Using db As New MascotDBConnection(F.Conn, 5)
             Assert.Equal(0, New DaemonFileTable(db, id).Reload())
@@ -189,7 +141,7 @@ Public Class StatusTests
         SelectTask(drop)
         Daemon.modGlobalGUI.g_StatusTreeFilters = New Daemon.modGlobalGUI.StatusTreeFilters With {.active = True, .task_name = "KEEP"}
         Try
-            Answer("OK", AddressOf Main.cmdStatusFilters.PerformClick)
+            WhileDialogs(AddressOf Main.cmdStatusFilters.PerformClick, Function(f) Press(f, "OK"))
             Dim root As TreeNode = Main.tvwStatus.Nodes("root")
             Assert.Equal({"task_" & keep}, root.Nodes.Cast(Of TreeNode).Select(Function(n) n.Name))
             Assert.Equal("--- Any ---", Daemon.modGlobalGUI.g_StatusTreeFilters.task_status)

@@ -1,4 +1,3 @@
-Imports System.Threading
 Imports MascotDataAccess
 Imports MascotLib
 
@@ -10,44 +9,9 @@ Imports MascotLib
 Public Class TaskRunTests
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "taskrun_tests")
     Private Shared ReadOnly DbFile As String = Path.Combine(Dir, "TaskDB.vdb5")
-    Private Const Ns As String = "http://www.quasanix.com/xmlns/schema/daemon_di_utils_1"
 
-    ' A fresh machine with short engine delays and the stand-in; the main form shown (its start
-    ' creates the task database and starts the engine), then the body run on it.
     Private Shared Sub WithGui(body As Action(Of Daemon.frmMain))
-        If Directory.Exists(Dir) Then Directory.Delete(Dir, True)
-        Directory.CreateDirectory(Dir)
-        File.WriteAllText(Path.Combine(Dir, "daemon_di_utils.xml"), $"<utilities xmlns=""{Ns}""/>")
-        File.WriteAllText(Path.Combine(Dir, "daemon_di_utils_1.xsd"), $"<xs:schema xmlns:xs=""http://www.w3.org/2001/XMLSchema"" targetNamespace=""{Ns}"" elementFormDefault=""qualified""><xs:element name=""utilities""/></xs:schema>")
-        Using p As New PreferenceStore(PreferenceStore.eArea.eUser, "Preferences", True)
-            p.SetValue("OdbcDbEngine", "5")
-            p.SetValue("OdbcDbDatabase", DbFile)
-            p.SetValue("BaseUrl", "http://127.0.0.1:18091/mascot/cgi/")
-            p.SetValue("AppDataPath", Dir)
-            p.SetValue("PeakListRoot", Path.Combine(Dir, "MGF"))
-            p.SetValue("ParametersFromFile", "1")
-            For Each delay In {"TimerTick", "NoDataDelay", "LockedOutDelay"}
-                p.SetValue(delay, "1")
-            Next
-            p.SetValue("TaskCheckInterval", 1)
-        End Using
-        Using p As New PreferenceStore(PreferenceStore.eArea.eGlobal, "Preferences", True)
-            p.SetValue("AppDataPath", Dir)
-        End Using
-        Dim server As Process = Process.Start(New ProcessStartInfo("mono", $"""{Path.Combine(AppContext.BaseDirectory, "SearchServer.exe")}"" 18091") With {.UseShellExecute = False})
-        Thread.Sleep(2000)
-        Dim main As Daemon.frmMain = Daemon.My.MyProject.Forms.frmMain
-        Try
-            main.Show()
-            body(main)
-        Finally
-            main.Close()
-            Using helper As New MascotServiceHelper
-                helper.StopMascotDaemonService(True)
-                WaitUntil(Function() Not helper.BlipService(True))
-            End Using
-            server.Kill()
-        End Try
+        TestHelpers.WithGui(Dir, 18091, body, ShortDelays)
     End Sub
 
     ' Fills the Task Editor as a user does (New, label, data files, schedule) and presses Run
@@ -56,8 +20,7 @@ Public Class TaskRunTests
         main.cmdTaskNew.PerformClick()
         main.txtTaskLabel.Text = label
         For Each f In files
-            File.WriteAllText(f, "BEGIN IONS" & vbLf & "PEPMASS=" & (500 + f.Length) & vbLf & "CHARGE=2+" & vbLf & "110.1 20" & vbLf & "175.1 40" & vbLf & "END IONS" & vbLf)
-            main.lstTaskFiles.Items.Add(f)
+            main.lstTaskFiles.Items.Add(WriteMgf(f))
         Next
         schedule.Checked = True
         main.TaskDateTimePicker.Value = start
@@ -67,14 +30,6 @@ Public Class TaskRunTests
             tasks.Reload()
             Return tasks.Where(Function(t) t.task_label = label).Single().task_UID.Value
         End Using
-    End Function
-
-    Private Shared Function WaitUntil(condition As Func(Of Boolean), Optional seconds As Integer = 30) As Boolean
-        For i = 1 To seconds * 5
-            If condition() Then Return True
-            Thread.Sleep(200)
-        Next
-        Return False
     End Function
 
     Private Shared Function GetTask(id As Integer) As DaemonTaskRow

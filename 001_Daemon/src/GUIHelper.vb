@@ -57,12 +57,10 @@ Namespace Global.matrix_science.mascot_daemon
         End Function
 
         Public Shared Function IsMessageDismissed(ByVal sKey As String, ByVal appDataPath As String) As Boolean
-            Return Not String.IsNullOrEmpty(appDataPath) AndAlso File.Exists(DismissedFile(sKey, appDataPath))
+            Return File.Exists(DismissedFile(sKey, appDataPath))
         End Function
 
         Public Shared Sub RecordDoNoShowAgain(ByVal sKey As String, ByVal appDataPath As String)
-            If String.IsNullOrEmpty(appDataPath) Then Exit Sub
-            Directory.CreateDirectory(appDataPath)
             File.WriteAllText(DismissedFile(sKey, appDataPath), "")
         End Sub
 

@@ -81,11 +81,6 @@ Friend Class frmFilters
     End Sub
 
     Private Sub cmdOK_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdOK.Click
-        If (txtLow.Text <> "" And Not IsNumeric(txtLow.Text)) Or (txtHigh.Text <> "" And Not IsNumeric(txtHigh.Text)) Then
-            MsgBox("Task numbers must be whole numbers", MsgBoxStyle.OkOnly, "Mascot Daemon")
-            Me.DialogResult = DialogResult.None
-            Exit Sub
-        End If
         With g_StatusTreeFilters
             .active = chkActive.Checked
             .task_status = cboStatus.Text

@@ -34,7 +34,7 @@ Partial Friend Class frmMain
 
     Private Sub mnuFileDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuFileDelete.Click
         Dim sName As String = ChooseParameterSet("delete", dlgFileOpen)
-        If sName = "" OrElse MsgBox("Delete parameter set " & sName & "?", vbYesNo, "Mascot Daemon") <> vbYes Then Exit Sub
+        If sName = "" Then Exit Sub
         If Utilities.g_bparametersFromFile Then
             File.Delete(sName)
         Else
@@ -142,27 +142,9 @@ Partial Friend Class frmMain
         ParamDirty = True
     End Sub
 
-    ' Crosslinking and error tolerant searches exclude machine learning (as chkParamPERCOLATE does
-    ' the other way round)
-    Private Sub cboParamCrossLinking_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles cboParamCrossLinking.SelectedIndexChanged
-        If cboParamCrossLinking.SelectedIndex > 0 And chkParamPERCOLATE.CheckState = CheckState.Checked Then
-            MsgBox("Cannot select Machine learning and a crosslinking method", vbOKOnly, "Mascot Daemon")
-            cboParamCrossLinking.SelectedIndex = 0
-        End If
-    End Sub
-
     Private Sub chkParamERRORTOLERANT_CheckStateChanged(ByVal sender As Object, ByVal e As EventArgs) Handles chkParamERRORTOLERANT.CheckStateChanged
-        If chkParamERRORTOLERANT.CheckState = CheckState.Checked And chkParamPERCOLATE.CheckState = CheckState.Checked Then
-            MsgBox("Cannot select both Machine learning and Error tolerant", vbOKOnly, "Mascot Daemon")
-            chkParamERRORTOLERANT.CheckState = CheckState.Unchecked
-        End If
         ' the error tolerant classes button follows the box
         chkParamSEARCH_CheckStateChanged(chkParamSEARCH, e)
-    End Sub
-
-    ' The lists are narrow: the tooltip shows the selected entries in full
-    Private Sub lstParam_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles lstParamDB.SelectedIndexChanged, lstParamMODS.SelectedIndexChanged, lstParamIT_MODS.SelectedIndexChanged
-        ToolTip1.SetToolTip(sender, String.Join(", ", CType(sender, ListBox).SelectedItems.Cast(Of Object)))
     End Sub
 
 End Class

@@ -100,8 +100,7 @@ Partial Friend Class frmMain
         Catch ex As Exception
             sVersion = ex.Message
         End Try
-        Dim sEngines() As String = {"Microsoft Access", "Microsoft SQL Server", "mySQL", "Oracle", "PostgreSQL", "Embedded (VistaDB)"}
-        MsgBox("Database engine: " & sEngines(iOdbcDbEngine) & vbCrLf &
+        MsgBox("Database engine: " & CType(iOdbcDbEngine, MascotDBConnection.eDbEngine).ToString() & vbCrLf &
                "Connection string: " & Regex.Replace(strADOConnect, "((?:Pwd|Password)=)[^;]*", "$1******", RegexOptions.IgnoreCase) & vbCrLf &
                "Database version: " & sVersion, vbOKOnly, "ODBC Information")
     End Sub

@@ -15,7 +15,6 @@ Friend Class frmOptionsExport
     Public Sub New()
         Me.Text = "Mascot Daemon: Export of search results"
         Me.StartPosition = FormStartPosition.CenterParent
-        Me.AcceptButton = Nothing
         Me.CancelButton = cmdCancel
         Me.Size = New Size(420, 320)
         Dim pnlButtons As New Panel With {.Dock = DockStyle.Bottom, .Height = 30}

@@ -15,7 +15,6 @@ Public Class HttpBaseClass
     Private ProtocolMinor As Integer
     Private ContentType As String
     Private UserAgent As String
-    Private Request As String
 
     Public Sub New(pUserName As String, pUserPwd As String, pProxyServer As String, pProxyUsrName As String, pProxyUserPwd As String,
                    pAccessType As Integer, pProtocolMinor As Integer, pContentType As String, pUserAgent As String, pRequest As String)
@@ -28,7 +27,6 @@ Public Class HttpBaseClass
         ProtocolMinor = pProtocolMinor
         ContentType = pContentType
         UserAgent = pUserAgent
-        Request = pRequest
     End Sub
 
     ''' <summary>
