@@ -62,14 +62,12 @@ Partial Friend Class frmMain
             .post_task_halt = PostTaskHalt
             .export_fields = ExportFields
         End With
-        ' a file is due now, at the start time, or (after another task) when the engine re-stamps it
-        Dim dNext As Date = If(optTaskSched_timed.Checked, task.start_time.Value, If(optTaskSched_after.Checked, Now.AddDays(36500), Now))
         Using DB As New MascotDBConnection(strADOConnect, iOdbcDbEngine)
             Dim iUID As Integer = TryToAddNew(New DaemonTaskTable(DB), task)
             If iUID = 0 Then Exit Sub
             If task.schedule_type <> "monitor" And task.schedule_type <> "follower" Then
                 For Each sFile As String In lstTaskFiles.Items
-                    TryToAddNew(New DaemonFileTable(DB, iUID), New DaemonFileRow With {.task_UID = iUID, .file_name = UNCPath.GetUNCPath(sFile).UNCName, .next_action = dNext})
+                    TryToAddNew(New DaemonFileTable(DB, iUID), New DaemonFileRow With {.task_UID = iUID, .file_name = UNCPath.GetUNCPath(sFile).UNCName, .next_action = Now})
                 Next
             End If
         End Using

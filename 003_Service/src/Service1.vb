@@ -757,6 +757,16 @@ InitError:
                         Case Else
                             ' What?? never get here...
                     End Select
+                    ' the task's files are due at the schedule's date (an after task's are re-stamped
+                    ' when the task it follows ends)
+                    If d <> Nothing Then
+                        Dim fileTable As New DaemonFileTable(db_connection, .task_UID.Value)
+                        fileTable.Reload()
+                        For Each f As DaemonFileRow In fileTable
+                            f.next_action = d
+                            TryToUpdateRow(fileTable, f)
+                        Next
+                    End If
 
                     ' validity check complete, now update status of task in database
                     .task_status = "running"
