@@ -8,7 +8,11 @@ Imports MascotLib
 ''' </summary>
 Public Class EngineTests
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "engine_tests")
-    Private Shared ReadOnly Odbc() As String = {"Driver={PostgreSQL Unicode};", "Uid=daemon;", "Pwd=daemon;", "Database=daemon_test;", "Server=localhost;", "Port=5432;"}
+    ' The ODBC connection string's parts, as the preferences keep them: PostgreSQL (4), or MariaDB for mySQL (2)
+    Private Shared Function Odbc(engine As Integer) As String()
+        If engine = 2 Then Return {"Driver={MySQL ODBC 8.0 Unicode Driver};", "Uid=daemon;", "Pwd=daemon;", "Database=daemon_test;", "Server=localhost;", "Port=3306;"}
+        Return {"Driver={PostgreSQL Unicode};", "Uid=daemon;", "Pwd=daemon;", "Database=daemon_test;", "Server=localhost;", "Port=5432;"}
+    End Function
 
     ' Makes the task database at the given version and the preferences that point the engine at it
     Private Shared Function MakeDatabase(engine As Integer, Optional version As String = MascotDBConnection.CurrentDBVersion) As String
@@ -16,7 +20,8 @@ Public Class EngineTests
         File.Delete(Path.Combine(Dir, "Mascot_Daemon_Event_Log.csv"))
         Dim sFile As String = Path.Combine(Dir, "TaskDB.vdb5")
         File.Delete(sFile)
-        Dim conn As String = If(engine = 5, $"data source='{sFile}'", String.Join("", Odbc))
+        Dim parts() As String = Odbc(engine)
+        Dim conn As String = If(engine = 5, $"data source='{sFile}'", String.Join("", parts))
         Using db As New MascotDBConnection(conn, engine)
             Dim cmd As Object = If(engine = 5, New VistaDB.Provider.VistaDBCommand(), New System.Data.Odbc.OdbcCommand())
             cmd.Connection = db.GetMascotDB()
@@ -29,8 +34,8 @@ Public Class EngineTests
             Assert.True(Service.modGlobal.UpdateDbCreateNewTables(db.GetMascotDB(), engine))
             db.SetDBVersion(version)
         End Using
-        SetMachinePreferences(Dir, 9, "OdbcDbDriver", Odbc(0), "OdbcDbUser", Odbc(1), "OdbcDbPassword", Utilities.Encrypt(Odbc(2)), "OdbcDbServer", Odbc(4),
-            "OdbcDbPort", Odbc(5), "OdbcDbEngine", engine.ToString(), "OdbcDbDatabase", If(engine = 5, sFile, Odbc(3)), "TaskCheckInterval", "1")
+        SetMachinePreferences(Dir, 9, "OdbcDbDriver", parts(0), "OdbcDbUser", parts(1), "OdbcDbPassword", Utilities.Encrypt(parts(2)), "OdbcDbServer", parts(4),
+            "OdbcDbPort", parts(5), "OdbcDbEngine", engine.ToString(), "OdbcDbDatabase", If(engine = 5, sFile, parts(3)), "TaskCheckInterval", "1")
         Return conn
     End Function
 
@@ -56,6 +61,7 @@ Public Class EngineTests
     End Function
 
     <Theory>
+    <InlineData(2)>
     <InlineData(4)>
     <InlineData(5)>
     Public Sub EngineStartsAnswersRunAndStopsOverIpc(engine As Integer)
@@ -215,6 +221,30 @@ Public Class EngineTests
                             End Sub)
         Dim merged As String = File.ReadAllText(Path.Combine(Dir, "MGF", id & " merge", "mascot_daemon_merge.mgf"))
         Assert.Equal(2, Split(merged, "BEGIN IONS").Length - 1)
+    End Sub
+
+    <Fact>
+    Public Sub ImportUtilityConvertsTheDataFileThatIsSearched()
+        FreshDir(Dir, True)
+        Dim conn As String = MakeDatabase(5)
+        UseSearchServer()
+        ' The converter is an outside program: a script that logs its arguments and copies its input to the -o path
+        Dim script As String = Path.Combine(Dir, "convert.sh"), args As String = Path.Combine(Dir, "convert.args")
+        File.WriteAllText(script, $"#!/bin/sh{vbLf}printf '%s\n' ""$@"" > '{args}'{vbLf}cp ""$1"" ""$3""{vbLf}")
+        Process.Start("chmod", $"+x ""{script}""").WaitForExit()
+        SetPreferences("PeakListConverter", script)
+        Dim utilityList As New UtilXmlAccess(Path.Combine(Dir, "daemon_di_utils.xml"), Path.Combine(Dir, "daemon_di_utils_1.xsd"))
+        Dim data As String = WriteMgf(Path.Combine(Dir, "sample.raw"))
+        Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "import", .schedule_type = "now", .import_filter = "PeakListConverter",
+            .filter_fields = Net.WebUtility.HtmlEncode(utilityList.GetUtilityOuterXML("PeakListConverter"))}, data)
+        WithEngine(Sub()
+                       Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "completed", 60), ReadLog(Dir))
+                       Assert.Equal(1, Returned(conn, id))
+                   End Sub)
+        Dim received() As String = File.ReadAllLines(args)
+        Assert.Equal({data, "-o"}, received.Take(2))
+        Assert.EndsWith(".mgf", received(2))
+        Assert.Equal(File.ReadAllText(data), File.ReadAllText(received(2)))
     End Sub
 
     <Fact>

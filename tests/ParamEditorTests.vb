@@ -13,7 +13,7 @@ Public Class ParamEditorFixture
 
     Public Sub New()
         FreshDir(Dir, True)
-        SetMachinePreferences(Dir, 18296, "ShowAllMods", "0")
+        SetMachinePreferences(Dir, 18296, ShortDelays.Concat({"ShowAllMods", "0"}).ToArray())
         Server = StartSearchServer(18296)
         Thread.Sleep(2000)
         Main = ShowMain()
@@ -94,6 +94,42 @@ Public Class ParamEditorTests
         Finally
             Utilities.g_bparametersFromFile = True
         End Try
+    End Sub
+
+    ' Edit > Preferences moves the parameter sets to the database and back; each time the Task Editor's New
+    ' and Run search with the default set of the new place, with no restart of the GUI
+    <Fact>
+    Public Sub DefaultSetOfTheStorageChosenInPreferencesIsSearched()
+        For Each fromFile As Boolean In {False, True}
+            Using t As New Windows.Forms.Timer With {.Interval = 200}
+                AddHandler t.Tick, Sub()
+                                       Dim f As Daemon.frmPreferences = Application.OpenForms.OfType(Of Daemon.frmPreferences).FirstOrDefault()
+                                       If f Is Nothing OrElse Not f.Visible Then Return
+                                       t.Stop()
+                                       If fromFile Then f.m_radSearchParmsTextFiles.Checked = True Else f.m_radSearchParmsDatabase.Checked = True
+                                       f.cmdSave.PerformClick()
+                                   End Sub
+                t.Start()
+                Main.mnuEditPreferences.PerformClick()
+            End Using
+            Main.tabMain.SelectedIndex = 2
+            Main.cmdTaskNew.PerformClick()
+            Assert.Equal(If(fromFile, Path.Combine(ParamEditorFixture.Dir, "parameters", "default.par"), "default"), Main.txtTaskParam.Text)
+            Main.txtTaskLabel.Text = "default set " & fromFile
+            Main.lstTaskFiles.Items.Add(WriteMgf(Path.Combine(ParamEditorFixture.Dir, fromFile & ".mgf")))
+            Main.cmdTaskRun.PerformClick()
+            Assert.True(WaitUntil(Function()
+                                      Using db As New MascotDataAccess.MascotDBConnection($"data source='{Path.Combine(ParamEditorFixture.Dir, "TaskDB.vdb5")}'", 5)
+                                          Dim tasks As New DaemonTaskTable(db)
+                                          tasks.Reload()
+                                          Dim task As DaemonTaskRow = tasks.Single(Function(x) x.task_label = Main.txtTaskLabel.Text)
+                                          Dim results As New DaemonResultTable(db)
+                                          results.LoadResultsForTask(task.task_UID.Value)
+                                          Return task.task_status = "completed" And results.Any(Function(r) r.returned.HasValue And r.accession > "")
+                                      End Using
+                                  End Function, 90), ReadLog(ParamEditorFixture.Dir))
+            Main.tabMain.SelectedIndex = 3
+        Next
     End Sub
 
     <Fact>

@@ -92,6 +92,19 @@ Public Class StatusTests
     End Sub
 
     <Fact>
+    Public Sub ResultNodeButtonsFollowItsOwnTask()
+        Dim done As Integer = AddRunTask("done", "completed", "x.mgf")
+        Dim running As Integer = AddRunTask("still running", "running", "y.mgf")
+        Dim node As TreeNode = SelectTask(running)
+        node.Expand()
+        Main.tvwStatus.SelectedNode = Main.tvwStatus.Nodes("root").Nodes("task_" & done)
+        Assert.True(Main.cmdStatusDelete.Enabled)
+        Main.tvwStatus.SelectedNode = node.Nodes(0)
+        Assert.False(Main.cmdStatusDelete.Enabled)
+        Assert.True(Main.cmdStatusPause.Enabled)
+    End Sub
+
+    <Fact>
     Public Sub PauseOfRunningTaskIsAnsweredByEngine()
         Dim id As Integer = AddRunTask("to pause", "new", "p1.mgf", "p2.mgf", "p3.mgf", "p4.mgf", "p5.mgf")
         WaitUntil(Function() TaskRow(id).task_status = "running")
@@ -124,7 +137,7 @@ Public Class StatusTests
         Dim folder As String = Path.Combine(StatusFixture.Dir, "MGF", id & " gone")
         Directory.CreateDirectory(folder)
         SelectTask(id)
-        WhileDialogs(AddressOf Main.cmdStatusDelete.PerformClick, Function(f) Press(f, "Yes"))
+        Main.cmdStatusDelete.PerformClick()
         Assert.Null(TaskRow(id))
         Using db As New MascotDBConnection(F.Conn, 5)
             Assert.Equal(0, New DaemonFileTable(db, id).Reload())

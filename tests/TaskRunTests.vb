@@ -92,6 +92,10 @@ Public Class TaskRunTests
                     Assert.Equal($"{first} first", GetTask(after).start_after)
                     Assert.True(WaitUntil(Function() Completed(after), 120))
                     Assert.True(Results(after).Single().submitted >= Results(first).Single().returned)
+                    ' with no running batch task left, the list's placeholder is nothing to wait on: the task starts now
+                    Dim alone As Integer = RunFromEditor(main, "alone", main.optTaskSched_after, Now, Path.Combine(Dir, "n.mgf"))
+                    Assert.Equal("now", GetTask(alone).schedule_type)
+                    Assert.True(WaitUntil(Function() Completed(alone), 120))
                 End Sub)
     End Sub
 End Class

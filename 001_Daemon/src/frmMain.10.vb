@@ -28,9 +28,11 @@ Partial Friend Class frmMain
             ElseIf cboTaskFilter.SelectedIndex > 0 Then
                 .filter_fields = Net.WebUtility.HtmlEncode(oUtilXmlAccess.GetUtilityOuterXML(sFilter))
             End If
-            .schedule_type = If(optTaskSched_monitor.Checked, "monitor", If(optTaskSched_timed.Checked, "timed", If(optTaskSched_after.Checked, "after", If(optTaskSched_follower.Checked, "follower", "now"))))
+            ' "No running batch tasks" (-1) has nothing to wait on: the task starts now
+            Dim bAfter As Boolean = optTaskSched_after.Checked AndAlso CType(cboTaskStartAfter.SelectedItem, ComboItemDataInt).ItemData <> -1
+            .schedule_type = If(optTaskSched_monitor.Checked, "monitor", If(optTaskSched_timed.Checked, "timed", If(bAfter, "after", If(optTaskSched_follower.Checked, "follower", "now"))))
             .start_time = If(optTaskSched_timed.Checked, TaskDateTimePicker.Value, Now)
-            If optTaskSched_after.Checked Then .start_after = cboTaskStartAfter.Text
+            If bAfter Then .start_after = cboTaskStartAfter.Text
             If optTaskSched_monitor.Checked Then .monitor_directory = UNCPath.GetUNCPath(txtTaskPath.Text).UNCName
             .monitor_filename = txtTaskWild.Text
             .new_files_only = chkTaskNewOnly.Checked

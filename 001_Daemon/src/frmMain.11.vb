@@ -55,7 +55,6 @@ Partial Friend Class frmMain
     Private Sub cmdStatusDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles cmdStatusDelete.Click, mnuActionDelete.Click, DeleteToolStripMenuItem.Click
         Dim sUID As String = SelectedTaskUID()
         If sUID = "" Then Exit Sub
-        If MsgBox("Delete task " & sUID & " and its results?", vbYesNo, "Mascot Daemon") <> vbYes Then Exit Sub
         DeleteTask(sUID)
         ' The deleted node may have been the selected one: show the task list again.
         tvwStatus.SelectedNode = tvwStatus.Nodes("root")

@@ -147,4 +147,9 @@ Partial Friend Class frmMain
         chkParamSEARCH_CheckStateChanged(chkParamSEARCH, e)
     End Sub
 
+    ' The lists are narrow: the tooltip shows the selected entries in full
+    Private Sub lstParam_SelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs) Handles lstParamDB.SelectedIndexChanged, lstParamMODS.SelectedIndexChanged, lstParamIT_MODS.SelectedIndexChanged
+        ToolTip1.SetToolTip(sender, String.Join(", ", CType(sender, ListBox).SelectedItems.Cast(Of Object)))
+    End Sub
+
 End Class

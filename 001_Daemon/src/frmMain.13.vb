@@ -62,7 +62,7 @@ Partial Friend Class frmMain
 
     ''' <summary>
     ''' The preferences dialog, with the refresh timer stopped; after a save the preferences are read
-    ''' again, the task database made ready and the engine restarted on them.
+    ''' again, the task database made ready, the engine restarted and the GUI set up on them as at start-up.
     ''' </summary>
     Private Sub mnuEditPreferences_Click(ByVal sender As Object, ByVal e As EventArgs) Handles mnuEditPreferences.Click
         tmrRefresh.Enabled = False
@@ -74,7 +74,6 @@ Partial Friend Class frmMain
             Exit Sub
         End If
         If Not CancelPreferences AndAlso LoadPreferences() AndAlso TaskDatabaseReady() Then
-            MascotServerUrl = default_mascot_url
             If Not IsCmdArgSet(CmdArgs, "-debug") Then
                 Using helper As New MascotServiceHelper
                     If helper.BlipService(True) Then
@@ -84,8 +83,7 @@ Partial Friend Class frmMain
                     helper.StartMascotDaemonService(True)
                 End Using
             End If
-            tvwStatus.Nodes.Clear()
-            PopulateStatus()
+            UsePreferences()
         End If
         tmrRefresh.Enabled = True
     End Sub

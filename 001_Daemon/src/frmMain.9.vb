@@ -39,22 +39,8 @@ Partial Friend Class frmMain
             End If
             m_frmSplash.Show()
         Loop
-        MascotServerUrl = default_mascot_url
         DistillerAvailable = TestForDistiller()
 
-        m_frmSplash.ShowMessage("Contacting Mascot Server ...")
-        If GetHttpDocWithLogin(MascotServerUrl, "client.pl?version", ServerVersion) Then
-            ServerVersion = Mid(ServerVersion, InStr(ServerVersion, "Version") + 8).TrimEnd()
-        Else
-            ServerVersion = ""
-        End If
-        Dim sParams As String = ""
-        If GetHttpDocWithLogin(MascotServerUrl, "get_params.pl", sParams) Then
-            File.WriteAllText(Path.Combine(myAppDataPath, "server.dat"), sParams)
-        End If
-        ReadServerDat()
-
-        m_frmSplash.ShowMessage("Loading tasks ...")
         m_Log = New MascotLog
         m_Log.Open(FileAccess.Read)
         For Each sColumn As String In {"Date", "Time", "Task", "Label", "Data file", "Message"}
@@ -67,11 +53,7 @@ Partial Friend Class frmMain
         AddHandler deleteTasksToolStripMenuItem_.Click, AddressOf deleteTasksToolStripMenuItem__Click
 
         HelpContext()
-        Directory.CreateDirectory(Path.Combine(myAppDataPath, "parameters"))
-        ConfirmParameterDefaultsExist()
-        PopulateStatus()
-        NewTaskForm()
-        NewParameterForm()
+        UsePreferences()
         Do While Not m_Log.EndOfStream
             ReadEventLogLine(m_Log.ReadLine)
         Loop
@@ -88,6 +70,31 @@ Partial Friend Class frmMain
         tabMain.SelectedIndex = 0
         StillStartingUp = False
         m_frmSplash.DelayClose(1)
+    End Sub
+
+    ' The work that follows the preferences, at start-up and after Edit > Preferences: the server's
+    ' version and lists, the default parameter set where parameters are now kept, the status and both editors
+    Private Sub UsePreferences()
+        MascotServerUrl = default_mascot_url
+        If StillStartingUp Then m_frmSplash.ShowMessage("Contacting Mascot Server ...")
+        If GetHttpDocWithLogin(MascotServerUrl, "client.pl?version", ServerVersion) Then
+            ServerVersion = Mid(ServerVersion, InStr(ServerVersion, "Version") + 8).TrimEnd()
+        Else
+            ServerVersion = ""
+        End If
+        Dim sParams As String = ""
+        If GetHttpDocWithLogin(MascotServerUrl, "get_params.pl", sParams) Then
+            File.WriteAllText(Path.Combine(myAppDataPath, "server.dat"), sParams)
+        End If
+        ReadServerDat()
+
+        If StillStartingUp Then m_frmSplash.ShowMessage("Loading tasks ...")
+        Directory.CreateDirectory(Path.Combine(myAppDataPath, "parameters"))
+        ConfirmParameterDefaultsExist()
+        tvwStatus.Nodes.Clear()
+        PopulateStatus()
+        NewTaskForm()
+        NewParameterForm()
     End Sub
 
     ''' <summary>
@@ -276,6 +283,7 @@ Partial Friend Class frmMain
                         EnableButtons4Task(e.Node.ImageKey)
                     Case "result"
                         StatusDisplay = "result"
+                        EnableButtons4Task(e.Node.Parent.ImageKey)
                         AddStatusColumns("Field", "Value")
                         Dim r As DaemonResultRow = New DaemonResultTable(DBConnect).GetResultNumber(CInt(sName(1)))
                         If r IsNot Nothing Then
@@ -342,7 +350,6 @@ Partial Friend Class frmMain
 
     Private Sub deleteTasksToolStripMenuItem__Click(ByVal sender As Object, ByVal e As EventArgs)
         If Not canDeleteSelectedTasks() Then Exit Sub
-        If MsgBox("Delete the selected tasks and their results?", vbYesNo, "Mascot Daemon") <> vbYes Then Exit Sub
         For Each li As ListViewItem In lvwStatus.SelectedItems.Cast(Of ListViewItem).ToList()
             DeleteTask(Split(li.SubItems(1).Text, ":")(0))
         Next

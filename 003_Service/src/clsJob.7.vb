@@ -173,7 +173,7 @@ Partial Friend Class clsJob
                                      "Command line: " & import_filter_path & GenericArgs,
                                      t_CurrentResult)
             'Launch format converson with redirection of standard output
-            Dim oProcStart As New ProcessStartInfo("""" & import_filter_path & """")
+            Dim oProcStart As New ProcessStartInfo(import_filter_path)
             oProcStart.CreateNoWindow = True
             oProcStart.WindowStyle = ProcessWindowStyle.Hidden
             m_GenericProc = New Process
