@@ -101,17 +101,10 @@ Public Class ParamEditorTests
     <Fact>
     Public Sub DefaultSetOfTheStorageChosenInPreferencesIsSearched()
         For Each fromFile As Boolean In {False, True}
-            Using t As New Windows.Forms.Timer With {.Interval = 200}
-                AddHandler t.Tick, Sub()
-                                       Dim f As Daemon.frmPreferences = Application.OpenForms.OfType(Of Daemon.frmPreferences).FirstOrDefault()
-                                       If f Is Nothing OrElse Not f.Visible Then Return
-                                       t.Stop()
-                                       If fromFile Then f.m_radSearchParmsTextFiles.Checked = True Else f.m_radSearchParmsDatabase.Checked = True
-                                       f.cmdSave.PerformClick()
-                                   End Sub
-                t.Start()
-                Main.mnuEditPreferences.PerformClick()
-            End Using
+            WithDialog(Of Daemon.frmPreferences)(Sub(f)
+                                                     If fromFile Then f.m_radSearchParmsTextFiles.Checked = True Else f.m_radSearchParmsDatabase.Checked = True
+                                                     f.cmdSave.PerformClick()
+                                                 End Sub, AddressOf Main.mnuEditPreferences.PerformClick)
             Main.tabMain.SelectedIndex = 2
             Main.cmdTaskNew.PerformClick()
             Assert.Equal(If(fromFile, Path.Combine(ParamEditorFixture.Dir, "parameters", "default.par"), "default"), Main.txtTaskParam.Text)

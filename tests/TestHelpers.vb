@@ -125,14 +125,14 @@ Friend Module TestHelpers
         Return sFile
     End Function
 
-    ' Runs the action while a timer on the UI thread hands each shown dialog (not the main or preferences form) to
-    ' answer, until answer returns True
+    ' Runs the action while a timer on the UI thread hands each shown dialog (not the main form, nor a preferences
+    ' form a test shows modeless) to answer, until answer returns True
     Friend Sub WhileDialogs(action As Action, answer As Func(Of Form, Boolean))
         Using t As New Windows.Forms.Timer With {.Interval = 200}
             AddHandler t.Tick, Sub()
                                    t.Stop()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                       If f.Visible And Not TypeOf f Is Daemon.frmMain And Not TypeOf f Is Daemon.frmPreferences AndAlso answer(f) Then Return
+                                       If f.Visible And Not TypeOf f Is Daemon.frmMain And Not (TypeOf f Is Daemon.frmPreferences And Not f.Modal) AndAlso answer(f) Then Return
                                    Next
                                    t.Start()
                                End Sub
