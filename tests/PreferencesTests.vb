@@ -5,7 +5,7 @@ Imports Daemon
 
 ''' <summary>
 ''' The preferences dialog: what it saves is what it and the engine load back; backup and restore of the
-''' task database; the ODBC drivers as unixODBC lists them.
+''' task database; the ODBC drivers as unixODBC lists them; Edit > Preferences asking again for unusable ones.
 ''' </summary>
 Public Class PreferencesTests
     Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "prefs_tests")
@@ -97,6 +97,33 @@ Public Class PreferencesTests
             tasks.Reload()
             Assert.Equal("it's saved", tasks.Cast(Of DaemonTaskRow).Single().task_label)
         End Using
+    End Sub
+
+    ' Edit > Preferences with a task database that can't be opened asks again, as the start does; the GUI and
+    ' a restarted engine then work on the connection given there
+    <Fact>
+    Public Sub UnusableConnectionSavedFromTheMenuIsAskedForAgain()
+        Dim shown As New List(Of Form)
+        Assert.True(WithGui(Dir, 18094, Sub(main)
+                                            WhileDialogs(AddressOf main.mnuEditPreferences.PerformClick,
+                                                         Function(f)
+                                                             If TypeOf f IsNot frmPreferences OrElse shown.Contains(f) Then Return False
+                                                             shown.Add(f)
+                                                             Dim p As frmPreferences = CType(f, frmPreferences)
+                                                             p.cboOdbcDbEngine.SelectedIndex = 4
+                                                             p.cboOdbcDriver.SelectedItem = "PostgreSQL Unicode"
+                                                             p.txtOdbcUser.Text = "daemon"
+                                                             p.txtOdbcPassword.Text = If(shown.Count = 1, "wrong", "daemon")
+                                                             p.txtOdbcDatabase.Text = "daemon_test"
+                                                             p.cmdSave.PerformClick()
+                                                             Return shown.Count = 2
+                                                         End Function)
+                                            Assert.Equal(2, shown.Count)
+                                            main.tabMain.SelectedIndex = 2
+                                            main.cmdTaskNew.PerformClick()
+                                            Assert.Contains("Pwd=daemon;", modGlobal.strADOConnect)
+                                            Assert.True(WaitUntil(Function() Text.RegularExpressions.Regex.Matches(ReadLog(Dir), "engine Start Up").Count = 2))
+                                        End Sub))
     End Sub
 
     <Fact>

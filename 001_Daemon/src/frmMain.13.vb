@@ -73,7 +73,17 @@ Partial Friend Class frmMain
             Me.Close()
             Exit Sub
         End If
-        If Not CancelPreferences AndAlso LoadPreferences() AndAlso TaskDatabaseReady() Then
+        If Not CancelPreferences Then
+            ' Preferences that can't be used, as at start-up: ask again, or close on Cancel
+            Do Until LoadPreferences() AndAlso TaskDatabaseReady()
+                Using f As New frmPreferences
+                    f.ShowDialog(Me)
+                End Using
+                If CancelPreferences Then
+                    Me.Close()
+                    Exit Sub
+                End If
+            Loop
             If Not IsCmdArgSet(CmdArgs, "-debug") Then
                 Using helper As New MascotServiceHelper
                     If helper.BlipService(True) Then
