@@ -138,13 +138,14 @@ Partial Friend Class frmSampleMap
                 ' scanned until one matches.
                 If xmlReader.GetAttribute("name") = method_name Then
                     found = True
+                    Protocol = ""
                     While (xmlReader.Read())
                         If xmlReader.NodeType = XmlNodeType.Element Then
                             Select Case xmlReader.Name
                                 Case "component"
                                     ' A component is only skipped for replicate if the protocol
-                                    ' was already read. Protocol otherwise still holds the value
-                                    ' from the previous parse.
+                                    ' was already read. Protocol is otherwise empty, as it is
+                                    ' reset when the method matches.
                                     If (LCase(Protocol) <> "replicate") Then
                                         ComponentList.Add(xmlReader.GetAttribute("name"))
                                     End If
@@ -426,6 +427,7 @@ Partial Friend Class frmSampleMap
 
         ' Rows split on the platform newline and cells on tabs. "a<tab>b<CRLF>c<tab>d" gives
         ' {0:{0:a,1:b},1:{0:c,1:d}}.
+        If clipboardvalue.EndsWith(Environment.NewLine) Then clipboardvalue = clipboardvalue.Substring(0, clipboardvalue.Length - Environment.NewLine.Length)
         Dim array As String() = Regex.Split(clipboardvalue, Environment.NewLine)
         Dim values As New Dictionary(Of Integer, Dictionary(Of Integer, String))
         For i As Integer = 0 To array.Length - 1
@@ -540,6 +542,10 @@ Partial Friend Class frmSampleMap
         'gets the upper left and lower right cell of the selection
         Dim dgvStartCell As DataGridViewCell = GetTopLeftCell(searchDGV)
         Dim dgvEndCell As DataGridViewCell = GetBottomRightCell(searchDGV)
+        If dgvStartCell Is Nothing Or dgvEndCell Is Nothing Then
+            MsgBox("You must select a range of cells within a single column", MsgBoxStyle.OkOnly, "Mascot Daemon")
+            Return
+        End If
 
         'evaluates if it is more than one cell to be populated
         Dim rowsCount As Integer = dgvEndCell.RowIndex - dgvStartCell.RowIndex + 1
