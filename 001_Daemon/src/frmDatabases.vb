@@ -248,6 +248,7 @@ Friend Class frmDatabases
 
         ' Draw the specified font on the string represented by the item:
         e.Graphics.DrawString(lstAvailableDB.Items(e.Index).ToString(), oFont, System.Drawing.SystemBrushes.ControlText, e.Bounds, StringFormat.GenericDefault)
+        oFont.Dispose()
 
 
     End Sub
