@@ -177,6 +177,8 @@ Partial Friend Class frmMain
 
             Else
                 QuantitationSummaryToolStripMenuItem.Enabled = False
+                NewSampleMapToolStripMenuItem.Enabled = False
+                LoadSampleMapToolStripMenuItem.Enabled = False
             End If
 
             'Enable Delete tasks menu item
