@@ -506,8 +506,9 @@ Partial Friend Class frmMain
             Dim thisNode As TreeNode = DirectCast(e.Item, TreeNode)
             ' Only result nodes, whose names start "result_", can be dragged.
             If thisNode.Name.Substring(0, 4).ToLower = "resu" Then
-                Me.DoDragDrop(e.Item, DragDropEffects.Copy)
                 indrag = True
+                Me.DoDragDrop(e.Item, DragDropEffects.Copy)
+                indrag = False
             End If
         End If
     End Sub
@@ -518,7 +519,7 @@ Partial Friend Class frmMain
         Dim p As Point = tvwStatus.PointToClient(Cursor.Position)
         If p.Y > tvwStatus.Height - 20 Then
             SendMessage(tvwStatus.Handle, &H115, 1, 1)
-        ElseIf p.Y < tvwStatus.Top + 20 Then
+        ElseIf p.Y < 20 Then
             SendMessage(tvwStatus.Handle, &H115, 0, 1)
         End If
 
