@@ -107,7 +107,7 @@ Partial Friend Class frmMain
                 End With
             End Using
         Catch ex As Exception
-            MsgBox("Cannot drop additional file onto a task that merges a batch of files into a single search", MsgBoxStyle.OkOnly, "Mascot Daemon")
+            MsgBox("Cannot drop file: " & ex.Message, MsgBoxStyle.OkOnly, "Mascot Daemon")
         End Try
     End Sub
 
@@ -159,6 +159,7 @@ Partial Friend Class frmMain
 
         ' Only a task node has rows that match its children. A double-click moves the tree
         ' selection to the child whose text equals the clicked row.
+        If tvwStatus.SelectedNode Is Nothing Then Exit Sub
         If Microsoft.VisualBasic.Left(tvwStatus.SelectedNode.Name, 4) <> "task" Then Exit Sub
         HitTest = lvwStatus.HitTest(e.Location)
 
@@ -300,7 +301,7 @@ Partial Friend Class frmMain
                 Next
 
             Catch ex As Exception
-
+                DisplayError(1, 0, " ", " ", "Cannot load follower tasks from task database: " & ex.Message)
             End Try
         End Using
 
@@ -346,7 +347,7 @@ Partial Friend Class frmMain
                 Next
 
             Catch ex As Exception
-
+                DisplayError(1, 0, " ", " ", "Cannot load batch tasks from task database: " & ex.Message)
             End Try
         End Using
 
@@ -433,7 +434,7 @@ Partial Friend Class frmMain
 
         ' The server must answer fileset_create with an id that begins "fileset_". Any other reply
         ' stops the combine before files are appended.
-        If fileset_id.Substring(0, 8) <> "fileset_" Then
+        If Microsoft.VisualBasic.Left(fileset_id, 8) <> "fileset_" Then
             MsgBox("Unrecognised response from Mascot Server: " & fileset_id, vbOKOnly, "Mascot Daemon")
             Me.Cursor = currentCursor
             Exit Sub
