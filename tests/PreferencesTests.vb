@@ -48,6 +48,10 @@ Public Class PreferencesTests
         f.txtOdbcDatabase.Text = "daemon_test"
         f.txtMascotPassword.Text = "secret"
         f.FlowLayoutPanel1.Controls.OfType(Of TextBox).Last().Text = "/bin/true"
+        ' A click on the batch-mode box reaches the box that is saved, with no other box on top of it
+        Dim batch As CheckBox = f.chkUseBatchMode
+        DirectCast(batch.Parent.Parent, TabControl).SelectedTab = DirectCast(batch.Parent, TabPage)
+        Assert.Same(batch, batch.Parent.GetChildAtPoint(New Drawing.Point(batch.Left + 5, batch.Top + 5), GetChildAtPointSkip.Invisible))
         f.cmdSave.PerformClick()
         Assert.False(modGlobalGUI.CancelPreferences)
 

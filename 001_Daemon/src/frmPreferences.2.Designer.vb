@@ -1299,6 +1299,7 @@ Partial Class frmPreferences
         Me.CheckBox1.TabIndex = 7
         Me.CheckBox1.Text = "Use batch mode for search submission"
         Me.CheckBox1.UseVisualStyleBackColor = True
+        Me.CheckBox1.Visible = False
         '
         'frmPreferences
         '
