@@ -28,10 +28,12 @@ Partial Friend Class frmPreferences
 				oUtilXmlAccess = New UtilXmlAccess(Path.Combine(myAppDataPath, "daemon_di_utils.xml"),
 												   Path.Combine(myAppDataPath, "daemon_di_utils_1.xsd"))
 			Catch ex As Exception
+				MsgBox(ex.Message, MsgBoxStyle.Exclamation, Text)
 			End Try
 		End If
 		' The same index refers to the same importer in all seven parallel arrays.
 		Elindex = 0
+		If Not IsNothing(oUtilXmlAccess) Then
 		For Each XMLnode As Xml.XmlNode In oUtilXmlAccess.UtilityNodeList
 			' This name is the key matched against stored setting names further down.
 			strDataImportName(Elindex) = XMLnode.Attributes.GetNamedItem("name").Value
@@ -82,6 +84,7 @@ Partial Friend Class frmPreferences
 
 			Elindex = Elindex + 1
 		Next
+		End If
 
 		m_chkEventLogInDatabase.Checked = False
 
