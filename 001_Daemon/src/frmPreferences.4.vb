@@ -394,8 +394,8 @@ Partial Friend Class frmPreferences
                 ' Only the first two lines are checked, against the layout WriteXml gives a
                 ' backup: the declaration first, the root element second. Table contents and
                 ' schema are not examined here.
-                If Not sFileLine1.Contains("<?xml version=""1.0"" standalone=""yes""?>") Then bCorrectSchema = False
-                If Not sFileLine2.Contains("<TaskDbDataSet>") Then bCorrectSchema = False
+                If sFileLine1 Is Nothing OrElse Not sFileLine1.Contains("<?xml version=""1.0"" standalone=""yes""?>") Then bCorrectSchema = False
+                If sFileLine2 Is Nothing OrElse Not sFileLine2.Contains("<TaskDbDataSet>") Then bCorrectSchema = False
 
                 If Not bCorrectSchema Then
                     MsgBox("Selected file is not a valid backup of the task database", , "Mascot Daemon")
