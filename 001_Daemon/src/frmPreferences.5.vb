@@ -21,10 +21,10 @@ Partial Friend Class frmPreferences
     ''' </summary>
     Private Function PopulateTables(ByRef command As Object, ByVal m_EscapeBackSlashes As Boolean, ByVal sFileName As String) As Boolean
 
-        Dim fs As New FileStream(sFileName, FileMode.Open)
         Dim ds As DataSet = New DataSet("TaskDbDataSet")
-        ds.ReadXml(fs)
-        fs.Close()
+        Using fs As New FileStream(sFileName, FileMode.Open)
+            ds.ReadXml(fs)
+        End Using
         Dim strTableNameInternal As String = ""
 
         ' Case-insensitive, so backup table names match the database's table names whatever their
@@ -106,14 +106,20 @@ Partial Friend Class frmPreferences
                                     sTemp.Append("'")
                                     Dim myString = sTemp.ToString()
                                     ' 4002 is 4000 characters plus the two quotes. The quotes are
-                                    ' stripped and the text is joined from 4000-character to_nclob
-                                    ' pieces; for example, 9000 characters gives pieces of 4000,
-                                    ' 4000 and 1000.
+                                    ' stripped and the text is joined from to_nclob pieces of up to
+                                    ' 4000 characters, never splitting a doubled quote; for example,
+                                    ' 9000 characters gives pieces of 4000, 4000 and 1000.
                                     If Len(myString) > 4002 And iOdbcDbEngine = 3 Then
                                         myString = Mid(myString, 2, Len(myString) - 2)
-                                        For myStart As Integer = 1 To Len(myString) Step 4000
-                                            sb.AppendFormat("to_nclob('{0}') || ", Mid(myString, myStart, 4000))
-                                        Next
+                                        Dim myStart As Integer = 1
+                                        While myStart <= Len(myString)
+                                            Dim myPiece As String = Mid(myString, myStart, 4000)
+                                            If (Len(myPiece) - Len(myPiece.TrimEnd("'"c))) Mod 2 = 1 Then
+                                                myPiece = Mid(myPiece, 1, Len(myPiece) - 1)
+                                            End If
+                                            sb.AppendFormat("to_nclob('{0}') || ", myPiece)
+                                            myStart += Len(myPiece)
+                                        End While
                                         ' Drops the trailing " || " left after the last piece.
                                         sb.Remove(sb.Length - 4, 4)
                                         sb.Append(", ")
@@ -129,7 +135,7 @@ Partial Friend Class frmPreferences
                                 Else
                                     ' The date is written as yyyy/MM/dd HH:mm:ss. The TO_DATE mask
                                     ' below must match this format.
-                                    Dim strTmp = String.Format("'{0}'", CDate(dr(dc.Ordinal).ToString()).ToString("yyyy/MM/dd HH:mm:ss"))
+                                    Dim strTmp = String.Format("'{0}'", CDate(dr(dc.Ordinal).ToString()).ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
                                     If iOdbcDbEngine = 3 Then
                                         strTmp = "TO_DATE(" & strTmp & ", 'YYYY/MM/DD HH24:MI:SS')"
                                     End If
@@ -141,8 +147,12 @@ Partial Friend Class frmPreferences
                                 If String.IsNullOrEmpty(dr(dc.Ordinal).ToString()) Then
                                     sb.Append("NULL, ")
                                 ElseIf IsNumericOrBooleanValue(dr(dc.Ordinal)) Then
-                                    ' Numbers and booleans go in unquoted as their ToString text.
-                                    sb.AppendFormat("{0}, ", dr(dc.Ordinal).ToString())
+                                    ' Numbers go in unquoted as invariant-culture text; booleans go in as 1 or 0.
+                                    If TypeOf dr(dc.Ordinal) Is Boolean Then
+                                        sb.Append(If(CBool(dr(dc.Ordinal)), "1, ", "0, "))
+                                    Else
+                                        sb.AppendFormat("{0}, ", Convert.ToString(dr(dc.Ordinal), System.Globalization.CultureInfo.InvariantCulture))
+                                    End If
                                 Else
                                     sb.AppendFormat("'{0}', ", dr(dc.Ordinal).ToString().Replace("'", "''"))
                                 End If
