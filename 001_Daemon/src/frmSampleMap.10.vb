@@ -20,7 +20,7 @@ Partial Friend Class frmSampleMap
 		If GetHttpDocWithLogin(MascotServerUrl, "client.pl?fileset_create", response) Then
 			' The server answers fileset_create with the new fileset id, which starts "fileset_";
 			' that id is used in the append call and returned on success.
-			If response.Substring(0, 8) = "fileset_" Then
+			If response.StartsWith("fileset_", StringComparison.Ordinal) Then
 				For Each drow In searchDGV.Rows
 					If CBool(drow.Cells("Include").Value) Then
 						' Only master_results URLs carry a file= result id, so included rows with
@@ -83,12 +83,12 @@ Partial Friend Class frmSampleMap
 		sb.Append(";generate_mime=1")
 		sb.Append(";_ignoreionsscorebelow=-1")
 		sb.Append(";_server_mudpit_switch=0.000000001")
-		sb.Append(";_sigthreshold=" & dSigThreshPep)
+		sb.Append(";_sigthreshold=" & dSigThreshPep.ToString(System.Globalization.CultureInfo.InvariantCulture))
 		sb.Append(";use_homology=1")
 
 		' Target FDR is sent only when positive; zero or negative omits the parameter.
 		If dTargetFDR > 0.0 Then
-			sb.Append(";_target_fdr=" & CStr(dTargetFDR))
+			sb.Append(";_target_fdr=" & dTargetFDR.ToString(System.Globalization.CultureInfo.InvariantCulture))
 		End If
 
 		If AtLeastVersion(ServerVersion, ("2.6")) Then
@@ -160,11 +160,11 @@ Partial Friend Class frmSampleMap
 		sb.Append(";generate_mime=1")
 		sb.Append(";_ignoreionsscorebelow=-1")
 		sb.Append(";_server_mudpit_switch=0.000000001")
-		sb.Append(";_sigthreshold=" & dSigThreshPep)
+		sb.Append(";_sigthreshold=" & dSigThreshPep.ToString(System.Globalization.CultureInfo.InvariantCulture))
 		sb.Append(";use_homology=1")
 
 		If dTargetFDR > 0.0 Then
-			sb.Append(";_target_fdr=" & CStr(dTargetFDR))
+			sb.Append(";_target_fdr=" & dTargetFDR.ToString(System.Globalization.CultureInfo.InvariantCulture))
 		End If
 
 		If AtLeastVersion(ServerVersion, ("2.6")) Then
@@ -332,6 +332,8 @@ Partial Friend Class frmSampleMap
 				m_frmProgress.lblSampleMapProgress.Text = "Writing search results to disk"
 				If m_frmProgress.cancelRequest Then
 					m_frmProgress.Close()
+					FileClose(fnum)
+					If outFile <> "" Then IO.File.Delete(outFile)
 					Return ""
 				End If
 
@@ -354,6 +356,7 @@ Partial Friend Class frmSampleMap
 		Finally
 			' Runs on every exit, including the cancel returns and the error-page throw.
 			FileClose(fnum)
+			If outFile <> tmpFile Then IO.File.Delete(tmpFile)
 		End Try
 
 		' outFile stays "" when the stream ends before a results part is found.
