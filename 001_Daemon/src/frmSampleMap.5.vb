@@ -69,7 +69,9 @@ Partial Friend Class frmSampleMap
         Dim ratio As String = ""
         Using reader As XmlReader = XmlReader.Create(xml_path)
             reader.MoveToContent()
-            While reader.Read()
+            Dim skipped As Boolean = False
+            While skipped OrElse reader.Read()
+                skipped = False
                 If reader.NodeType = XmlNodeType.Element Then
                     Select Case reader.Name
                         Case "peptideMatch"
@@ -123,15 +125,19 @@ Partial Friend Class frmSampleMap
                         Case "xic"
                             ' Skip jumps over the whole subtree, whose content is not needed here.
                             reader.Skip()
+                            skipped = True
 
                         Case "correctionMatrixJI"
                             reader.Skip()
+                            skipped = True
 
                         Case "predictionMatrix"
                             reader.Skip()
+                            skipped = True
 
                         Case "perfectObservedSpectrum"
                             reader.Skip()
+                            skipped = True
 
                         Case "originalRatio"
                             If reader.GetAttribute("inc") = "true" And reader.GetAttribute("valid") = "true" Then
@@ -157,11 +163,11 @@ Partial Friend Class frmSampleMap
                                                 Exit For
                                             ElseIf CompName = IsotopeDict.Item(sStudyVariable) & " / " & IsotopeDict.Item(component2) Then
                                                 ' we want to add the reciprokal
-                                                Dim valueStr As Double = 1 / CDbl(reader.GetAttribute("value"))
+                                                Dim valueStr As Double = 1 / Double.Parse(reader.GetAttribute("value"), System.Globalization.CultureInfo.InvariantCulture)
                                                 If branch.Nodes(newRatio) Is Nothing Then
-                                                    branch.Nodes.Add(newRatio, CStr(valueStr))
+                                                    branch.Nodes.Add(newRatio, valueStr.ToString(System.Globalization.CultureInfo.InvariantCulture))
                                                 ElseIf branch.Nodes(newRatio).Text = "placeholder" Then
-                                                    branch.Nodes(newRatio).Text = CStr(valueStr)
+                                                    branch.Nodes(newRatio).Text = valueStr.ToString(System.Globalization.CultureInfo.InvariantCulture)
                                                 End If
                                                 Exit For
                                             End If
@@ -180,6 +186,7 @@ Partial Friend Class frmSampleMap
 
                         Case "hitRatios"
                             reader.Skip()
+                            skipped = True
 
                         ' The component stays set for the following originalRatio and
                         ' absoluteValue elements until the next partner.
@@ -199,15 +206,19 @@ Partial Friend Class frmSampleMap
 
                         Case "rawfiles"
                             reader.Skip()
+                            skipped = True
 
                         Case "header"
                             reader.Skip()
+                            skipped = True
 
                         Case "mqm:quantitation"
                             reader.Skip()
+                            skipped = True
 
                         Case "peptideGrouping"
                             reader.Skip()
+                            skipped = True
 
                         ' Reaching a protein, peptide or average section ends the read, so
                         ' peptideMatch elements after them are never seen.
