@@ -397,7 +397,7 @@ Partial Friend Class frmSampleMap
         Dim sb As New StringBuilder
         Dim myFilset As String = ""
         If GetHttpDocWithLogin(MascotServerUrl, "client.pl?fileset_create", myFilset) Then
-            If myFilset.Substring(0, 8) = "fileset_" Then
+            If myFilset.StartsWith("fileset_", StringComparison.Ordinal) Then
 
                 ' If no row qualifies, the append request is still sent, with no files.
                 For Each row As DataGridViewRow In searchDGV.Rows
@@ -458,10 +458,10 @@ Partial Friend Class frmSampleMap
         sb.Append(";generate_mime=1")
         sb.Append(";_ignoreionsscorebelow=-1")
         sb.Append(";_server_mudpit_switch=0.000000001")
-        sb.Append(";_sigthreshold=" & dSigThreshPep)
+        sb.Append(";_sigthreshold=" & dSigThreshPep.ToString(System.Globalization.CultureInfo.InvariantCulture))
         sb.Append(";use_homology=1")
         ' A target FDR of 0 means "<not set>", so the parameter is omitted.
-        If dTargetFDR > 0 Then sb.Append(";_target_fdr=" & dTargetFDR)
+        If dTargetFDR > 0 Then sb.Append(";_target_fdr=" & dTargetFDR.ToString(System.Globalization.CultureInfo.InvariantCulture))
         If AtLeastVersion(ServerVersion, "2.6") Then
             ' Servers before 2.6 get no count type; True maps to PSM counting.
             If bFDRType Then
