@@ -16,12 +16,12 @@ Partial Friend Class frmSampleMap
         sbQuery.Append(";generate_mime=1")
         sbQuery.Append(";_ignoreionsscorebelow=-1")
         sbQuery.Append(";_server_mudpit_switch=0.000000001")
-        sbQuery.Append(";_sigthreshold=" & CStr(dSigThreshPep))
+        sbQuery.Append(";_sigthreshold=" & Convert.ToString(dSigThreshPep, System.Globalization.CultureInfo.InvariantCulture))
         sbQuery.Append(";use_homology=1")
 
         ' A target FDR of zero or less omits the parameter entirely.
         If dTargetFDR > 0 Then
-            sbQuery.Append(";_target_fdr=" & dTargetFDR)
+            sbQuery.Append(";_target_fdr=" & Convert.ToString(dTargetFDR, System.Globalization.CultureInfo.InvariantCulture))
         End If
 
         ' The FDR count type is sent only to servers at version 2.6 or later.
@@ -57,7 +57,10 @@ Partial Friend Class frmSampleMap
         ConfigureHttp()
 
         Try
-            Return Await GetRequestMimeAsync(Path.GetTempFileName, filePath, r1, "Mascot Daemon")
+            Dim sTempFile As String = Path.GetTempFileName
+            Dim sResult As String = Await GetRequestMimeAsync(sTempFile, filePath, r1, "Mascot Daemon")
+            If sResult <> sTempFile Then File.Delete(sTempFile)
+            Return sResult
         Catch ex As Exception
             MsgBox(ex.Message, , "Mascot Daemon")
             Return ""
@@ -94,10 +97,20 @@ Partial Friend Class frmSampleMap
                 While Not sr.EndOfStream
                     input = sr.ReadLine()
                     ' The first line starting with "--" is taken as the MIME boundary. Everything
-                    ' before it is discarded.
+                    ' before it is discarded, unless it is an error page.
                     If seperator = "" And input.StartsWith("--") Then
                         seperator = input
                         Exit While
+                    End If
+                    If input.Contains("<TITLE>Fatal Error</TITLE>") Or input.Contains("<title>Matrix Science - Not logged in</title>") Or input.Contains("<h1>Software error:</h1>") Then
+                        sOutFile = sFilePath
+                        sOut = FreeFile()
+                        FileOpen(sOut, sOutFile, OpenMode.Output)
+                        PrintLine(sOut, input)
+                        While Not sr.EndOfStream
+                            PrintLine(sOut, sr.ReadLine())
+                        End While
+                        Throw (New Exception("Failed to export search results for " & resfile & ". Details in " & sOutFile))
                     End If
                 End While
 
@@ -112,8 +125,8 @@ Partial Friend Class frmSampleMap
                     ElseIf input.Contains(csv_file_name) Then
                         ' The text after the last "=" in the part header becomes the file
                         ' extension. For example, a header ending "filename=F001234.csv" gives
-                        ' "<temp path>.F001234.csv", so the empty temp file created by the caller
-                        ' stays behind and the data goes to a sibling file.
+                        ' "<temp path>.F001234.csv", so the data goes to a sibling file and the
+                        ' caller deletes the empty temp file it created.
                         file_count = InStrRev(input, "=", -1, CompareMethod.Text)
                         hit_count = Mid(input, file_count + 1)
                         sOutFile = sFilePath & "." & hit_count
