@@ -444,11 +444,11 @@ Partial Friend Class frmSampleMap
 
                     Try
 
-                        ' False truncates an existing file. Only UnauthorizedAccessException is
-                        ' handled here, and any other failure propagates.
+                        ' False truncates an existing file. UnauthorizedAccessException and
+                        ' IOException are handled here, and any other failure propagates.
                         writer = New StreamWriter(newQSfilename, False, Encoding.UTF8)
 
-                    Catch ex As UnauthorizedAccessException
+                    Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IOException
 
                         MsgBox("Unable to save file " & newQSfilename, vbOKOnly, "Mascot Daemon")
 

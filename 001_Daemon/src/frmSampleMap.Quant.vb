@@ -197,10 +197,10 @@ Partial Friend Class frmSampleMap
         If strTextFname > "" Then
           quantWriter = Nothing
           Try
-            ' An existing file is overwritten as UTF-8. Only UnauthorizedAccessException is caught
-            ' here, and it ends the run.
+            ' An existing file is overwritten as UTF-8. UnauthorizedAccessException and IOException
+            ' are caught here, and they end the run.
             quantWriter = New IO.StreamWriter(strTextFname, False, System.Text.Encoding.UTF8)
-          Catch ex As UnauthorizedAccessException
+          Catch ex As Exception When TypeOf ex Is UnauthorizedAccessException OrElse TypeOf ex Is IOException
             MsgBox("Unable to save file " & strTextFname, MsgBoxStyle.OkOnly, "Mascot Daemon")
             m_frmProgress.Close()
             Return
