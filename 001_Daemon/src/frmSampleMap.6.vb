@@ -211,7 +211,7 @@ Partial Friend Class frmSampleMap
     ''' </summary>
     Private Sub cmdSMSettings_Click(sender As Object, e As EventArgs) Handles cmdSMSettings.Click
         Dim frmSampleMapSettings As New frmSampleMapSettings
-        frmSampleMapSettings.txtSigThreshPep.Text = CStr(dSigThreshPep)
+        frmSampleMapSettings.txtSigThreshPep.Text = dSigThreshPep.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
         'Fill the list of FDRs
         frmSampleMapSettings.cboTargetFDR.Items.Clear()
@@ -261,7 +261,7 @@ Partial Friend Class frmSampleMap
             dOutlierSigLev = 0.05
             frmSampleMapSettings.txtOutlierSigLev.Enabled = False
         End If
-        frmSampleMapSettings.txtOutlierSigLev.Text = CStr(dOutlierSigLev)
+        frmSampleMapSettings.txtOutlierSigLev.Text = dOutlierSigLev.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
         frmSampleMapSettings.chkOutputUnique.Checked = bOutputUnique
 
@@ -287,9 +287,9 @@ Partial Friend Class frmSampleMap
 
         frmSampleMapSettings.ShowDialog()
         If frmSampleMapSettings.DialogResult = System.Windows.Forms.DialogResult.OK Then
-            ' CDbl parses with the current culture, so the text must use the local decimal
+            ' Val reads the text as the Leave handlers write it, with a dot as decimal
             ' separator.
-            dSigThreshPep = CDbl(frmSampleMapSettings.txtSigThreshPep.Text)
+            dSigThreshPep = Val(frmSampleMapSettings.txtSigThreshPep.Text)
             Select Case frmSampleMapSettings.cboTargetFDR.SelectedIndex
                 Case 1
                     dTargetFDR = 0.1
@@ -318,7 +318,7 @@ Partial Friend Class frmSampleMap
                 bFDRType = True
             End If
 
-            dOutlierSigLev = CDbl(frmSampleMapSettings.txtOutlierSigLev.Text)
+            dOutlierSigLev = Val(frmSampleMapSettings.txtOutlierSigLev.Text)
             bOutputUnique = frmSampleMapSettings.chkOutputUnique.Checked
 
             bOutputAvergeIntensity = CBool(frmSampleMapSettings.chkOutputAverage.Checked)

@@ -17,7 +17,7 @@ Public Class frmSampleMapSettings
         ' Val ignores locale, so "0,1" parses as 0 and is rejected. Writing dVal back replaces the
         ' text with its parsed value, e.g. "0.1x" becomes 0.1.
         If (dVal >= 0.005 And dVal <= 0.2) Then
-            txtOutlierSigLev.Text = dVal
+            txtOutlierSigLev.Text = dVal.ToString(System.Globalization.CultureInfo.InvariantCulture)
         Else
             ''Did not get an expected value
             MsgBox("Valid range for outlier significance level is 0.005 to 0.2", , "Mascot Daemon")
@@ -31,7 +31,7 @@ Public Class frmSampleMapSettings
         ' Val reads only the leading number and returns 0 for empty or non-numeric text, so such
         ' input falls below 1E-18 and is reset to 0.05.
         If (dVal >= 0.000000000000000001 And dVal <= 0.99) Then
-            Me.txtSigThreshPep.Text = dVal
+            Me.txtSigThreshPep.Text = dVal.ToString(System.Globalization.CultureInfo.InvariantCulture)
         Else
             MsgBox("Valid range for significance threshold for peptide matches is 1E-18 to 0.99", , "Mascot Daemon")
             Me.txtSigThreshPep.Text = "0.05"
