@@ -118,7 +118,7 @@ Public Class MascotDBConnection
             End If
 
 
-            Dim rd As Object
+            Dim rd As Object = Nothing
             Try
                 rd = cmd.ExecuteReader
                 rd.Read()
@@ -130,6 +130,8 @@ Public Class MascotDBConnection
                 If Not (ex.Message.ToString.Contains("[42S02]") Or ex.Message.ToString.Contains("[42P01]") Or ex.Message.ToString.Contains("Table does not exist")) Then
                     Return ex.Message
                 End If
+            Finally
+                If rd IsNot Nothing Then rd.Close()
             End Try
 
             ' Version assumed when the task table has every column checked below.
@@ -163,6 +165,7 @@ Public Class MascotDBConnection
 
             ' Column metadata is read, not row data, so an empty task table still gives a version.
             dTable = rd.GetSchemaTable()
+            rd.Close()
 
             Dim columnName As String
             For Each row As DataRow In dTable.Rows
