@@ -197,6 +197,29 @@ Public Class EngineTests
     End Sub
 
     <Fact>
+    Public Sub TaskLeftRunningIsCancelledAtStartWhenItsPeakListCacheCannotBeMade()
+        Dim conn As String = MakeDatabase(5)
+        UseSearchServer()
+        ' No folder can be made under a file
+        Dim blocker As String = Path.Combine(Dir, "not-a-folder")
+        File.WriteAllText(blocker, "")
+        SetPreferences("PeakListRoot", Path.Combine(blocker, "MGF"))
+        Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "left running", .schedule_type = "now"}, WriteMgf(Path.Combine(Dir, "a.mgf")))
+        ' As an engine that stopped left it: running, with the answer Pending to a request it took
+        Using db As New MascotDBConnection(conn, 5)
+            Dim table As New DaemonTaskTable(db)
+            Dim task As DaemonTaskRow = table.GetTask(id)
+            task.task_status = "running" : task.action_request = Nothing : task.action_response = "Pending"
+            table.Update(task)
+        End Using
+        WithEngine(Sub()
+                       Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "cancelled"), ReadLog(Dir))
+                       Assert.Equal("", If(GetTask(conn, id).action_response, ""))
+                   End Sub)
+        Assert.Equal(0, Returned(conn, id))
+    End Sub
+
+    <Fact>
     Public Sub FailingPreTaskCommandWithWaitAndHaltPausesTask()
         Dim conn As String = MakeDatabase(5)
         UseSearchServer()

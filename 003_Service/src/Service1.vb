@@ -27,6 +27,8 @@ Public Class Service1
     Private Shared g_bRunningAsService As System.Nullable(Of Boolean) = Nothing
     Public Shared g_iServiceSyncPoint As Integer = 0       ' Interlocked
     Private Shared m_frm As Object = Nothing
+    Private Shared m_mtxGlobal As System.Threading.Mutex = Nothing
+    Private Shared m_mtxLocal As System.Threading.Mutex = Nothing
 
     'UserService overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()>
@@ -83,6 +85,7 @@ Public Class Service1
                 End If
             Catch ex As Exception
                 MessageBox.Show($"The service failed to {what}. Are you logged in as an administrator?", "Mascot Daemon", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return
             End Try
         End If
 
@@ -106,7 +109,7 @@ Public Class Service1
                 Dim accessRule As System.Security.AccessControl.MutexAccessRule = New System.Security.AccessControl.MutexAccessRule(New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.WorldSid, Nothing), System.Security.AccessControl.MutexRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
                 securitySettings.AddAccessRule(accessRule)
 
-                Dim mtx As New System.Threading.Mutex(False, "Global\33B948B2-3A72-43A5-BFC4-862A7CDF2C26", Nothing, securitySettings)
+                m_mtxGlobal = New System.Threading.Mutex(False, "Global\33B948B2-3A72-43A5-BFC4-862A7CDF2C26", Nothing, securitySettings)
             Catch ex As Exception
 
             End Try
@@ -114,7 +117,7 @@ Public Class Service1
                 Dim securitySettings As System.Security.AccessControl.MutexSecurity = New System.Security.AccessControl.MutexSecurity()
                 Dim accessRule As System.Security.AccessControl.MutexAccessRule = New System.Security.AccessControl.MutexAccessRule(New System.Security.Principal.SecurityIdentifier(System.Security.Principal.WellKnownSidType.WorldSid, Nothing), System.Security.AccessControl.MutexRights.FullControl, System.Security.AccessControl.AccessControlType.Allow)
                 securitySettings.AddAccessRule(accessRule)
-                Dim mtx As New System.Threading.Mutex(False, "Local\5BCECAC6-AC28-4BA2-825F-14B8504DD045", Nothing, securitySettings)
+                m_mtxLocal = New System.Threading.Mutex(False, "Local\5BCECAC6-AC28-4BA2-825F-14B8504DD045", Nothing, securitySettings)
             Catch ex As Exception
 
             End Try
@@ -381,12 +384,14 @@ InitError:
             Using connection As New MascotDBConnection(strADOConnect, iOdbcDbEngine)
 
                 Dim table As New DaemonTaskTable(connection)
+                Dim update_table As New DaemonTaskTable(connection)
 
                 table.Reload()
                 For Each row In table
                     If GetFieldOrDefault(row.action_response, "") = "Pending" And
                         GetFieldOrDefault(row.action_request, "") = "" Then
                         row.action_response = ""
+                        update_table.Update(row)
                     End If
 
                     If row.task_status = "running" Or row.task_status = "paused" Or row.task_status = "new" Then
@@ -406,6 +411,8 @@ InitError:
                                     End Try
                                     If Not IO.Directory.Exists(peak_cache_folder) Then
                                         row.task_status = "cancelled"
+                                        strTaskStatus = "cancelled"
+                                        update_table.Update(row)
                                         g_Log.AddEvent(MascotLog.eEventLevel.eError, lTaskID, strTaskLabel, " ", "(MDS1174) Unable to create peak list cache folder " & peak_cache_folder)
                                     End If
                                 End If
@@ -845,7 +852,7 @@ InitError:
             g_Log.AddEvent(MascotLog.eEventLevel.eError, 0, " ", " ", s)
 
             task.action_request = Nothing
-            task.action_response = strError
+            task.action_response = If(strError > "", strError, s)
             Using db_connection2 = New MascotDBConnection(strADOConnect, iOdbcDbEngine)
                 Dim table2 = New DaemonTaskTable(db_connection2)
                 table2.Update(task)
