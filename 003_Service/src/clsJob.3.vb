@@ -121,9 +121,9 @@ Partial Class clsJob
                             Select Case id_line(0)
                                 Case "selectpeptides"
                                     results.selectpeptides = CType(id_line(1), Short)
+                                    Exit For
                             End Select
                         End If
-                        Exit For
                     End If
                 Next i
             End If
