@@ -148,7 +148,7 @@ Partial Friend Class clsJob
             i = 0
             ' Skips to the first line starting with "ionquery". Lines after it are read in groups
             ' of three.
-            While Not (Left(resultinfo.lines(i), 8) = "ionquery") And (i <= UBound(resultinfo.lines))
+            While (i <= UBound(resultinfo.lines)) AndAlso Not (Left(resultinfo.lines(i), 8) = "ionquery")
                 i = i + 1
             End While
             ' Each group is the query text, its score and its threshold value, each as
@@ -193,6 +193,7 @@ Partial Friend Class clsJob
 
         If (follow_up > 0) And (resultinfo.queries > 0) And (resultinfo.selectpeptides = 1) Then
             FileClose(fnum)
+            fnum = 0
         End If
 
         ' Protein-level mode. follow_up 1 compares hit_number with fu_score directly, and
@@ -342,6 +343,7 @@ ErrTrap:
 
 ErrTrap2:
         On Error Resume Next
+        If fnum > 0 Then FileClose(fnum)
         my_job_searching = False
         PleasePause = False
         PauseTask()
