@@ -375,7 +375,7 @@ MakeMime_Error:
             psi.UseShellExecute = False
             psi.RedirectStandardInput = True
 
-            Dim myProcess As New Process()
+            Using myProcess As New Process()
             myProcess.StartInfo = psi
             myProcess.Start()
 
@@ -400,6 +400,7 @@ MakeMime_Error:
                 ' exit code is not read.
                 ms.Write(sMimeTail)
                 ms.Close()
+            End Using
             End Using
 
         Catch ex As Exception
