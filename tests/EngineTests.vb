@@ -227,9 +227,13 @@ Public Class EngineTests
         File.Delete(output)
         Dim id As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "external", .schedule_type = "now",
             .pre_task_command = $"sh -c ""echo <taskname> > {output}; exit 3""", .pre_task_wait = True, .pre_task_halt = True}, WriteMgf(Path.Combine(Dir, "a.mgf")))
+        ' A command that cannot be started halts its task too
+        Dim missing As Integer = AddTask(conn, New DaemonTaskRow With {.task_label = "missing", .schedule_type = "now",
+            .pre_task_command = Path.Combine(Dir, "no-such-command"), .pre_task_wait = True, .pre_task_halt = True}, WriteMgf(Path.Combine(Dir, "b.mgf")))
         WithEngine(Sub()
                                 Assert.True(WaitUntil(Function() GetTask(conn, id).task_status = "paused"), ReadLog(Dir))
                                 Assert.Equal("external", File.ReadAllText(output).Trim())
+                                Assert.True(WaitUntil(Function() GetTask(conn, missing).task_status = "paused"), ReadLog(Dir))
                             End Sub)
     End Sub
 

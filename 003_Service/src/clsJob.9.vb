@@ -34,13 +34,13 @@ Partial Friend Class clsJob
                     'this line should be a parent mass and intensity and may be followed by M+ / M++ etc
                     'or this line should be "First Scan" and the next a second scan (will ignore these two)
                     If Val(sText) > 0 Then 'parent mass
-                        ' A tab takes priority over a space as separator. A limit of 2 keeps the
-                        ' rest of the line in the second part, e.g. "1001.0 2" gives "1001.0" and
-                        ' "2".
+                        ' A tab takes priority over a space as separator. A limit of 3 keeps the
+                        ' charge alone in the second part and any further columns in the third,
+                        ' e.g. "1001.0 2" gives "1001.0" and "2".
                         If InStr(sText, vbTab) > 0 Then
-                            sParts = Split(sText, vbTab, 2)
+                            sParts = Split(sText, vbTab, 3)
                         Else
-                            sParts = Split(sText, " ", 2)
+                            sParts = Split(sText, " ", 3)
                         End If
                         If UBound(sParts) > 0 Then 'second element should be a charge number (plus or whatever)
                             'ignore any more columns
@@ -48,8 +48,8 @@ Partial Friend Class clsJob
                                 objOutTS.WriteLine("BEGIN IONS")
                                 objOutTS.WriteLine("TITLE=" & s)
                                 dblMassThisCharge = Val(sParts(CShort(0)))
-                                If UBound(sParts) = 1 Then
-                                    intChargeThisCharge = sParts(CShort(1))
+                                If UBound(sParts) >= 1 Then
+                                    intChargeThisCharge = Val(sParts(CShort(1)))
                                 Else
                                     intChargeThisCharge = 0
                                 End If
@@ -599,12 +599,12 @@ L0:
             Return myExecCmd
 
         Catch e As MascotException
-            ' After the exception is logged, execution reaches Return 0, the same value as a zero
-            ' exit code.
+            ' After the exception is logged, execution reaches Return -1, which the caller takes as
+            ' a failed exit code, not as a zero one.
             g_Log.AddEvent(e.Category, uID, task_label, my_data_file, "(MDS1105) " & e.Message, t_CurrentResult)
         End Try
 
-        Return 0
+        Return -1
 
     End Function
     Private Function AbandonGeneric() As Boolean
