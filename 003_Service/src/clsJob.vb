@@ -190,6 +190,7 @@ ErrHandler:
 
             If Interlocked.CompareExchange(m_iSyncPoint, 1, 0) <> 0 Then
                 Console.WriteLine(Now() & " " & uID & " FirstTime: Attempt to Take_Action blocked by m_iSyncPoint")
+                Interlocked.Exchange(m_iSharedSyncPoint, 0)
                 Return
             End If
             Try
