@@ -62,8 +62,9 @@ Partial Friend Class clsJob
 				End If
 				folder = Left(folder, InStrRev(folder, DirSepChar))
 				factor = FILE_NOTIFY_CHANGE_FILE_NAME Or FILE_NOTIFY_CHANGE_DIR_NAME
-				hWatched = 0
-				hWatched = FindFirstChangeNotification(folder, CInt(sub_directories), factor)
+				If hWatched = 0 Then
+					hWatched = FindFirstChangeNotification(folder, CInt(sub_directories), factor)
+				End If
 				If hWatched = FILE_ACTION_ADDED Then
 					hWatched = 0
 				End If
@@ -344,6 +345,7 @@ BatchPrepErr:
 				End If
 			End If
 			upload_content = ""
+			rover_path = ""
 
 			If upload_path > "" Then
 				If Left(upload_path, Len(Peak_list_cache)) = Peak_list_cache Then
@@ -364,7 +366,7 @@ BatchPrepErr:
 			If File.Exists(my_data_path) Then
 				my_data_file = Path.GetFileName(my_data_path)
 			ElseIf Directory.Exists(my_data_path) Then
-				my_data_file = Path.GetDirectoryName(my_data_path)
+				my_data_file = Path.GetFileName(my_data_path.TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar))
 			End If
 			On Error GoTo SUB_ERR
 
