@@ -828,7 +828,7 @@ ErrorHandler:
     ' --------------------------------------------------------------------
     Public Function GetMascotExecutablePath(ByVal mascot_task_id As String) As String
         Dim login_path As String
-        Dim regKey As Microsoft.Win32.RegistryKey
+        Dim regKey As Microsoft.Win32.RegistryKey = Nothing
         Dim sCwd As String
         Try
             regKey = Microsoft.Win32.Registry. _
@@ -853,6 +853,8 @@ ErrorHandler:
             End If
         Catch ex As Exception
             Return ""
+        Finally
+            If Not regKey Is Nothing Then regKey.Close()
         End Try
 
         sCwd = My.Computer.FileSystem.CurrentDirectory
@@ -880,11 +882,13 @@ ErrorHandler:
             myProcessStart.CreateNoWindow = True
             myProcessStart.UseShellExecute = False
             myProcessStart.RedirectStandardOutput = True
-            Dim myProcess As New Process
-            myProcess.StartInfo = myProcessStart
-            myProcess.Start()
-            Using rd As StreamReader = myProcess.StandardOutput
-                sMascotRunning = rd.ReadToEnd
+            Using myProcess As New Process
+                myProcess.StartInfo = myProcessStart
+                myProcess.Start()
+                Using rd As StreamReader = myProcess.StandardOutput
+                    sMascotRunning = rd.ReadToEnd
+                End Using
+                myProcess.WaitForExit()
             End Using
         Catch ex As Exception
             Return ""
