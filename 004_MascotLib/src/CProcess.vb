@@ -182,6 +182,7 @@ Public Class HttpRequestResponse
                 Dim pos As Integer
                 Dim tempfilename As String
 
+                Try
                 'read headers until first boundary
                 Do While Not readStream.EndOfStream
                     sLine = readStream.ReadLine()
@@ -236,7 +237,9 @@ Public Class HttpRequestResponse
                     PrintLine(fnum, sLine) 'write file
                 Loop
                 readStream.Close()
-                FileClose(fnum)
+                Finally
+                    FileClose(fnum)
+                End Try
             End Using
             ' The file has already been written at this point. Only the returned name is
             ' cleared.
@@ -632,7 +635,7 @@ Public Class MascotLog
                 End If
             End If
         Catch ex As Exception
-            Me.AddEvent(eEventLevel.eError, 0, String.Empty, String.Empty, String.Format("(MDS1085) Failed to open Mascot Daemon log file for reading: {0}", ex.Message), True)
+            MascotLog.CreateWindowsEventLogEntry(String.Format("(MDS1085) Failed to open Mascot Daemon log file for reading: {0}", ex.Message), EventLogEntryType.Error)
         End Try
 
     End Sub
