@@ -142,6 +142,12 @@ Public NotInheritable Class UNCPath
       If Assign(_local, _error = ERROR_NOT_CONNECTED) Then
         Try
           'The path is local or a drive letter that isn't connected to a network resource, use WMI
+          If Items Is Nothing Then
+            Dim MySearcher As New System.Management.ManagementObjectSearcher( _
+                New System.Management.ManagementScope(DirSepChar + DirSepChar + "." + DirSepChar + "root" + DirSepChar + "cimv2"), _
+                New System.Management.ObjectQuery("select Name, Path, Type from win32_share WHERE Type='0'"))
+            Items = MySearcher.Get()
+          End If
           For Each mo As System.Management.ManagementObject In Items
             If UCase(Left(_origpath, Len(mo("Path")))) = UCase(mo("Path")) Then
 
@@ -372,7 +378,7 @@ Public Module Utilities
         Ret = 1
       End If
 
-      If WaitForFinish Then
+      If WaitForFinish AndAlso Not P Is Nothing Then
         P.WaitForExit()
         Ret = P.ExitCode
       End If
@@ -409,7 +415,7 @@ Public Module Utilities
     If Not bStdOut And Not bStdErr Then
       Throw (New System.ApplicationException("StdOut and StdErr both false"))
     End If
-    Dim _process As New Process
+    Using _process As New Process
     Dim retVal As String = String.Empty
 
     Try
@@ -427,11 +433,18 @@ Public Module Utilities
       Throw New MascotException(MascotLog.eEventLevel.eError, 0, " ", " ", sMessage)
     End Try
 
+    Dim errRead As Func(Of String) = Nothing
+    Dim errResult As IAsyncResult = Nothing
+    If bStdErr Then
+      errRead = AddressOf _process.StandardError.ReadToEnd
+      errResult = errRead.BeginInvoke(Nothing, Nothing)
+    End If
     If bStdOut Then retVal = _process.StandardOutput.ReadToEnd()
-    If bStdErr Then retVal &= _process.StandardError.ReadToEnd()
+    If bStdErr Then retVal &= errRead.EndInvoke(errResult)
 
     _process.WaitForExit()
     Return retVal
+    End Using
   End Function
 
   ' Completes when the process exits, or is cancelled with the token.
@@ -470,15 +483,15 @@ Public Module Utilities
       Return FolderPath
     End If
     MyLocalName = DirSepChar + DirSepChar + System.Environment.MachineName
-    If UCase(Left(FolderPath, Len(MyLocalName))) = UCase(MyLocalName) Then
+    If UCase(Left(FolderPath, Len(MyLocalName))) <> UCase(MyLocalName) Then
       Return FolderPath
     End If
     If Items Is Nothing Then
       Dim MyScope As System.Management.ManagementScope = New System.Management.ManagementScope(DirSepChar + DirSepChar + "." + DirSepChar + "root" + DirSepChar + "cimv2")
       Dim MySearcher As System.Management.ManagementObjectSearcher = _
               New System.Management.ManagementObjectSearcher("select Name, Path, Type from win32_share WHERE Type='0'")
-      MySearcher.Scope = MyScope
       Try
+        MySearcher.Scope = MyScope
         MyScope.Connect()
         Items = MySearcher.Get()
       Catch ex As Exception
