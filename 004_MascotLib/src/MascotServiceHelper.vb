@@ -62,6 +62,8 @@ Public Class MascotServiceHelper
             filename = key.GetValue("DisplayName")
         Catch ex As Exception
             Console.WriteLine("Exception expected - no registry entry for service")
+        Finally
+            If key IsNot Nothing Then key.Close()
         End Try
 
         If String.IsNullOrEmpty(filename) Then
@@ -108,7 +110,9 @@ Public Class MascotServiceHelper
                             Case ServiceControllerStatus.Stopped, ServiceControllerStatus.Paused
                                 Try
                                     svc.Start()
-                                    svc.WaitForStatus(ServiceControllerStatus.Running)
+                                    svc.WaitForStatus(ServiceControllerStatus.Running, TimeSpan.FromMilliseconds(1000))
+                                Catch ex3 As System.ServiceProcess.TimeoutException
+                                    'not running yet - the loop checks the status again
                                 Catch ex2 As Exception
 
                                     If ex2.InnerException.Message = "Access is denied" = True Then
