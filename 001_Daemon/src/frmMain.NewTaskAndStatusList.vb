@@ -93,16 +93,15 @@ Partial Friend Class frmMain
 
     Private Sub lvwStatus_MouseMove(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles lvwStatus.MouseMove
 
-        'UPGRADE_NOTE: Hit_Test_Info was upgraded to Hit_Test_Info_Renamed. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
-        Dim Hit_Test_Info_Renamed As ListViewHitTestInfo
+        Dim hitInfo As ListViewHitTestInfo
 
-        Hit_Test_Info_Renamed = Me.lvwStatus.HitTest(e.Location)
+        hitInfo = Me.lvwStatus.HitTest(e.Location)
         ' The cursor is reset first so that moving off a link restores the arrow. Only subitems
         ' tagged "Hyperlink" get the hand.
         Me.lvwStatus.Cursor = Cursors.Default
-        If Hit_Test_Info_Renamed.SubItem IsNot Nothing Then
-            If Hit_Test_Info_Renamed.SubItem.Tag IsNot Nothing Then
-                If Hit_Test_Info_Renamed.SubItem.Tag.ToString() = "Hyperlink" Then
+        If hitInfo.SubItem IsNot Nothing Then
+            If hitInfo.SubItem.Tag IsNot Nothing Then
+                If hitInfo.SubItem.Tag.ToString() = "Hyperlink" Then
                     Me.lvwStatus.Cursor = Cursors.Hand
                 End If
             End If
@@ -116,28 +115,27 @@ Partial Friend Class frmMain
         Dim sResult As String = String.Empty
         Dim sTaskID As String
 
-        'UPGRADE_NOTE: Hit_Test_Id was upgraded to Hit_Test_Id_Renamed. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="A9E4979A-37FA-4718-9994-97DD76ED70A7"'
-        Dim Hit_Test_Id_Renamed As ListViewHitTestInfo
+        Dim hitInfo As ListViewHitTestInfo
 
-        Hit_Test_Id_Renamed = Me.lvwStatus.HitTest(e.Location)
+        hitInfo = Me.lvwStatus.HitTest(e.Location)
 
         ' Right clicks are ignored here because the context menu is set up in MouseUp.
         If e.Button = System.Windows.Forms.MouseButtons.Right Then
             Exit Sub
         End If
 
-        If Hit_Test_Id_Renamed.SubItem IsNot Nothing Then
-            If Hit_Test_Id_Renamed.SubItem.Tag IsNot Nothing AndAlso Hit_Test_Id_Renamed.SubItem.Tag.ToString() = "Hyperlink" Then
+        If hitInfo.SubItem IsNot Nothing Then
+            If hitInfo.SubItem.Tag IsNot Nothing AndAlso hitInfo.SubItem.Tag.ToString() = "Hyperlink" Then
                 ' A link whose text contains "Cancel Search" carries the task id after that
                 ' prefix. For example, "Cancel Search 123" sends kill_job for task_id=123.
-                If InStr(Hit_Test_Id_Renamed.SubItem.Text, "Cancel Search") <> 0 Then
-                    sTaskID = Hit_Test_Id_Renamed.SubItem.Text.Replace("Cancel Search ", "")
+                If InStr(hitInfo.SubItem.Text, "Cancel Search") <> 0 Then
+                    sTaskID = hitInfo.SubItem.Text.Replace("Cancel Search ", "")
                     GetHttpDocWithLogin(MascotServerUrl, "client.pl?kill_job&task_id=" & sTaskID, sURL)
                 Else
                     Try
                         ' Any other link text is passed to ExecCmd as it stands. A failure is
                         ' shown to the user and not rethrown.
-                        ExecCmd(Hit_Test_Id_Renamed.SubItem.Text, sResult) 'the hyperlink may be changed to something else
+                        ExecCmd(hitInfo.SubItem.Text, sResult) 'the hyperlink may be changed to something else
                     Catch ex As Exception
                         MsgBox(ex.Message, MsgBoxStyle.OkOnly, "Mascot Daemon")
                     End Try

@@ -62,7 +62,7 @@ Partial Friend Class frmMain
 
     ' A task node's results are added when it is expanded (its "dummy_" child only gives the glyph).
     Private Sub tvwStatus_BeforeExpand(ByVal sender As Object, ByVal e As TreeViewCancelEventArgs) Handles tvwStatus.BeforeExpand
-        If Microsoft.VisualBasic.Left(e.Node.Name, 5) = "task_" And e.Node.Nodes.Count > 0 Then Sprog(e.Node)
+        If Microsoft.VisualBasic.Left(e.Node.Name, 5) = "task_" And e.Node.Nodes.Count > 0 Then AddResultNodes(e.Node)
     End Sub
 
     ' A click on a column header sorts by it; a second click on the same column reverses the order.

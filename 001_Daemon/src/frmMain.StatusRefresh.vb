@@ -75,7 +75,7 @@ Partial Friend Class frmMain
 
     End Sub
 
-    Private Sub Sprog(ByRef ThisNode As TreeNode)
+    Private Sub AddResultNodes(ByRef ThisNode As TreeNode)
         ' Drops the placeholder child added by StatusRefresh before real results are added.
         If Microsoft.VisualBasic.Left(ThisNode.FirstNode().Name, 5) = "dummy" Then
             ThisNode.FirstNode().Remove()
@@ -238,7 +238,7 @@ Partial Friend Class frmMain
                             ' its status part is not refreshed afterwards.
                             NewTask.Tag = Task.schedule_type + "_" + Task.task_UID.Value.ToString + "_" + Task.task_status
                             ' The empty "dummy_" child gives the node an expand glyph before any
-                            ' results are loaded. Sprog removes it.
+                            ' results are loaded. AddResultNodes removes it.
                             NewTask.Nodes.Add("dummy_" + TaskString, "")
                             NewTask.Collapse()
                             DoneChangeForRefresh = True
@@ -268,7 +268,7 @@ Partial Friend Class frmMain
 
                         ' Check for progress
                         If NewTask.IsExpanded And Task.task_status = "running" Then
-                            Sprog(NewTask)
+                            AddResultNodes(NewTask)
                         End If
                         StatusDaemonFull.Remove(TaskString)
                     End If

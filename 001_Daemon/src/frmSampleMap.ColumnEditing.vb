@@ -392,17 +392,17 @@ Partial Friend Class frmSampleMap
         End If
 
         'seeds minimum value
-        Dim iMaxRowIndex As Integer = dgView.Rows.Count - 1
-        Dim iMaxColIndex As Integer = dgView.Columns.Count - 1
+        Dim iMinRowIndex As Integer = dgView.Rows.Count - 1
+        Dim iMinColIndex As Integer = dgView.Columns.Count - 1
 
         For Each dgvCell As DataGridViewCell In dgView.SelectedCells
             ' Seeded with the last indexes and lowered to the smallest row and column seen. The
             ' two may come from different cells, e.g. cells (col 2,row 5) and (col 4,row 1) give
             ' (2,1).
-            If dgvCell.RowIndex < iMaxRowIndex Then iMaxRowIndex = dgvCell.RowIndex
-            If dgvCell.ColumnIndex < iMaxColIndex Then iMaxColIndex = dgvCell.ColumnIndex
+            If dgvCell.RowIndex < iMinRowIndex Then iMinRowIndex = dgvCell.RowIndex
+            If dgvCell.ColumnIndex < iMinColIndex Then iMinColIndex = dgvCell.ColumnIndex
         Next
-        Return dgView(iMaxColIndex, iMaxRowIndex)
+        Return dgView(iMinColIndex, iMinRowIndex)
     End Function
 
     'returns the last DataGridViewCell that fell within the range

@@ -90,16 +90,16 @@ Partial Friend Class frmSampleMap
             Using sr As StreamReader = New StreamReader(Await MyHttpClient.GetStreamAsync(sURL))
 
                 Dim input As String = ""
-                Dim seperator As String = ""
-                Dim file_count As Integer
-                Dim hit_count As String
+                Dim sBoundary As String = ""
+                Dim iEqualsPos As Integer
+                Dim sExtension As String
 
                 While Not sr.EndOfStream
                     input = sr.ReadLine()
                     ' The first line starting with "--" is taken as the MIME boundary. Everything
                     ' before it is discarded, unless it is an error page.
-                    If seperator = "" And input.StartsWith("--") Then
-                        seperator = input
+                    If sBoundary = "" And input.StartsWith("--") Then
+                        sBoundary = input
                         Exit While
                     End If
                     If input.Contains("<TITLE>Fatal Error</TITLE>") Or input.Contains("<title>Matrix Science - Not logged in</title>") Or input.Contains("<h1>Software error:</h1>") Then
@@ -120,16 +120,16 @@ Partial Friend Class frmSampleMap
 
                     If IsNothing(input) Then Exit While
 
-                    If input.StartsWith(seperator) Then
+                    If input.StartsWith(sBoundary) Then
                         'Continue
                     ElseIf input.Contains(csv_file_name) Then
                         ' The text after the last "=" in the part header becomes the file
                         ' extension. For example, a header ending "filename=F001234.csv" gives
                         ' "<temp path>.F001234.csv", so the data goes to a sibling file and the
                         ' caller deletes the empty temp file it created.
-                        file_count = InStrRev(input, "=", -1, CompareMethod.Text)
-                        hit_count = Mid(input, file_count + 1)
-                        sOutFile = sFilePath & "." & hit_count
+                        iEqualsPos = InStrRev(input, "=", -1, CompareMethod.Text)
+                        sExtension = Mid(input, iEqualsPos + 1)
+                        sOutFile = sFilePath & "." & sExtension
                         sOut = FreeFile()
                         FileOpen(sOut, sOutFile, OpenMode.Output)
                         Exit While
@@ -200,13 +200,13 @@ Partial Friend Class frmSampleMap
                 End If
 
                 'Continue writing
-                seperator &= "--"
+                sBoundary &= "--"
                 While True
                     input = Await sr.ReadLineAsync()
                     If IsNothing(input) Then
                         Exit While
                     End If
-                    If input = seperator Then Exit While
+                    If input = sBoundary Then Exit While
                     PrintLine(sOut, input)
                 End While
 
