@@ -79,21 +79,21 @@ Partial Friend Class clsJob
                     Dim i As Short
                     For i = 0 To UBound(DataLines)
                         ' Test each mass in turn
-                        Dim bKeep As Boolean = False
+                        Dim bIsStopMass As Boolean = False
                         ' Val reads only the leading number, so "1234.5 100" gives 1234.5.
                         ' Parameter lines, headers and blank lines give 0 and are always kept.
                         Dim dMass As Single = Val(DataLines(i))
                         If dMass > 0 Then
                             For J As Short = 0 To iStops - 1
                                 If Math.Abs(dMass - stop_masses(J)) <= tolVal(tol, tolu, dMass) Then
-                                    ' A set bKeep means the line matched a stop mass and is left
+                                    ' A set bIsStopMass means the line matched a stop mass and is left
                                     ' out of sData.
-                                    bKeep = True
+                                    bIsStopMass = True
                                     Exit For
                                 End If
                             Next J
                         End If
-                        If Not bKeep Then
+                        If Not bIsStopMass Then
                             sData = sData & DataLines(i) & EOLstring
                         End If
                     Next i
@@ -515,7 +515,7 @@ CloseFile:
             Dim dtDaemonFile = New DaemonFileTable(dbMascot, uID)
             dtDaemonFile.Reload()
             ' The merge file is overwritten on each call.
-            Using reader As TextWriter = New StreamWriter(chunkFile, False, Encoding.UTF8)
+            Using writer As TextWriter = New StreamWriter(chunkFile, False, Encoding.UTF8)
                 ' After merging peak lists, insert into the table a new file entry for
                 ' the merged file
 
@@ -549,7 +549,7 @@ CloseFile:
                                             strLine = streamReader.ReadLine()      'look for start of mgf
                                         Loop
                                         If Not (streamReader.Peek < 0) Then
-                                            reader.WriteLine(strLine)
+                                            writer.WriteLine(strLine)
                                             Dim linesIn(65529) As Char
                                             ' Copies in 65530-character blocks. For 140000
                                             ' characters, two full blocks are written in the loop,
@@ -558,7 +558,7 @@ CloseFile:
                                             If linesRead < 65530 Then ReDim Preserve linesIn(linesRead - 1)
                                             strLine = New String(linesIn)
                                             While linesRead = 65530
-                                                reader.Write(strLine)
+                                                writer.Write(strLine)
                                                 linesRead = streamReader.Read(linesIn, 0, 65530)
                                                 If linesRead < 65530 Then ReDim Preserve linesIn(linesRead - 1)
                                                 strLine = New String(linesIn)
@@ -573,13 +573,13 @@ CloseFile:
                                                     Exit While
                                                 End If
                                             End While
-                                            reader.Write(strLine)
-                                            reader.WriteLine()
+                                            writer.Write(strLine)
+                                            writer.WriteLine()
                                         End If                   ' if not EOF after reading!
                                     End Using
-                                Case "Sequest (.DTA)" : reformatDTA(strPath, reader)
-                                Case "Finnigan (.ASC)" : reformatASC(strPath, reader)
-                                Case "Micromass (.PKL)" : reformatPKL(strPath, reader)
+                                Case "Sequest (.DTA)" : reformatDTA(strPath, writer)
+                                Case "Finnigan (.ASC)" : reformatASC(strPath, writer)
+                                Case "Micromass (.PKL)" : reformatPKL(strPath, writer)
                                 Case Else
                                     ' The merge file is left partly written and no row is added.
                                     g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, "", "(MDS1182) File format cannot be merged in Daemon: " & strType, False)

@@ -16,10 +16,10 @@ Partial Friend Class clsJob
 
         Dim strBuf As String
         Dim fnum As Short
-        Dim current_score As Integer
-        Dim hit_number As Integer
+        Dim hit_mass As Integer
+        Dim hit_score As Integer
         Dim resultinfo As RESULT_INFO
-        Dim search_status As String, results_url As String, result_line As String, results_file As String
+        Dim search_status As String, hit_database As String, hit_accession As String, results_file As String
         Dim i As Integer
         Dim proceed As Boolean
         Dim next_action As Date
@@ -48,10 +48,10 @@ Partial Friend Class clsJob
 
         If ErrorCode < 0 Then
             results_file = " "
-            results_url = " "
-            result_line = "<error>"
-            hit_number = 0
-            current_score = 0
+            hit_database = " "
+            hit_accession = "<error>"
+            hit_score = 0
+            hit_mass = 0
             If ErrorCode = -2 Then
                 search_status = "Search killed"
             Else
@@ -62,7 +62,7 @@ Partial Friend Class clsJob
             ' can block for five hours. Partial data from a failed read is reset so later steps
             ' don't use it.
             For i = 1 To 5
-                proceed = ParseResult(result_line, current_score, hit_number, search_status, results_url, results_file, resultinfo)
+                proceed = ParseResult(hit_accession, hit_mass, hit_score, search_status, hit_database, results_file, resultinfo)
                 If proceed Then
                     Exit For
                 Else
@@ -76,10 +76,10 @@ Partial Friend Class clsJob
         ' characters.
         If results_file = "" Then
             results_file = " "
-            results_url = " "
-            result_line = "<error>"
-            hit_number = 0
-            current_score = 0
+            hit_database = " "
+            hit_accession = "<error>"
+            hit_score = 0
+            hit_mass = 0
             If ErrorCode > 0 Then
                 search_status = Left(GetMascotErrorText(task_mascot_url, ErrorCode, t_CurrentFile.mascot_task_id, ServerVersion), 250)
             Else
@@ -196,15 +196,15 @@ Partial Friend Class clsJob
             fnum = 0
         End If
 
-        ' Protein-level mode. follow_up 1 compares hit_number with fu_score directly, and
+        ' Protein-level mode. follow_up 1 compares hit_score with fu_score directly, and
         ' follow_up 2 adds the score offset to the protein threshold.
         If resultinfo.selectpeptides = 0 Then
             If follow_up = 1 Then
-                If hit_number < fu_score Then
+                If hit_score < fu_score Then
                     discarded = True
                 End If
             ElseIf follow_up = 2 Then
-                If hit_number < resultinfo.sigscoreprot + sig_score Then
+                If hit_score < resultinfo.sigscoreprot + sig_score Then
                     discarded = True
                 End If
             End If
@@ -304,9 +304,9 @@ Partial Friend Class clsJob
         ' Results are dropped only when discarding is enabled, the result failed, and no single
         ' query passed. Otherwise status is recorded and results exported.
         If fu_discard And discarded And proceedQuery Then
-            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search results discarded (score of " & hit_number & " less than specified threshold)", t_CurrentResult)
+            g_Log.AddEvent(MascotLib.MascotLog.eEventLevel.eInformation, uID, task_label, my_data_file, "Search results discarded (score of " & hit_score & " less than specified threshold)", t_CurrentResult)
         Else
-            HangOnStatus(result_line, current_score, hit_number, search_status, results_url, resultinfo.resultsUrl)
+            HangOnStatus(hit_accession, hit_mass, hit_score, search_status, hit_database, resultinfo.resultsUrl)
             If export_fields > "" Then ExportResults(resultinfo.file, resultinfo.exportpath)
         End If
 

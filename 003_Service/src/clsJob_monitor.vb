@@ -223,7 +223,7 @@ MonitorPrepExit:
     Protected Function FollowerPrep() As Boolean
         On Error GoTo FollowPrepErr
 
-        Dim sSQL As String
+        Dim sErr As String
         FollowerPrep = False
 
         Console.WriteLine(CStr(Now) & " " & CStr(uID) & " Enter FollowerPrep")
@@ -276,8 +276,8 @@ MonitorPrepExit:
         Exit Function
 
 FollowPrepErr:
-        sSQL = "(MDS1030) " & CStr(Err.Number) & ": " & Err.Description
-        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sSQL, False)
+        sErr = "(MDS1030) " & CStr(Err.Number) & ": " & Err.Description
+        Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sErr, False)
         next_class_action = DateTime.FromOADate(Now.ToOADate + (follower_action_delay / 3600 / 24))
     End Function
 
@@ -293,7 +293,7 @@ FollowPrepErr:
 		t_CurrentFile = Nothing
 		t_CurrentResult = New DaemonResultRow
 
-		Dim sSQL As String
+		Dim sErr As String
 		Using dbconn As New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
 			Dim tblFile As New DaemonFileTable(dbconn, uID)
 			tblFile.SortString = "next_action asc"
@@ -326,8 +326,8 @@ FollowPrepErr:
 		Exit Function
 
 BatchPrepErr:
-		sSQL = "(MDS1031) " & CStr(Err.Number) & ": " & Err.Description
-		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sSQL, False)
+		sErr = "(MDS1031) " & CStr(Err.Number) & ": " & Err.Description
+		Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", sErr, False)
 	End Function
 
 	Protected Sub PrepDataPathParams()

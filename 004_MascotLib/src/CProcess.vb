@@ -348,7 +348,7 @@ Public Class MascotLog
 
     Private m_twLogFile As TextWriter = Nothing
     Private m_fsLogFile As FileStream = Nothing
-    Private m_swEventLog As StreamReader = Nothing
+    Private m_srEventLog As StreamReader = Nothing
     Private m_Log2Table As Boolean = False
     Private m_strADOConnect As String
     Private m_iOdbcDbEngine As Integer
@@ -362,11 +362,11 @@ Public Class MascotLog
             If m_AccessType <> FileAccess.Read Then
                 Throw New ApplicationException("MascotLog not opened in read mode")
             End If
-            If m_swEventLog Is Nothing Then
+            If m_srEventLog Is Nothing Then
                 Me.OpenForReading()
             End If
-            If Not m_swEventLog Is Nothing Then
-                Return m_swEventLog.EndOfStream
+            If Not m_srEventLog Is Nothing Then
+                Return m_srEventLog.EndOfStream
             Else
                 Return True
             End If
@@ -410,11 +410,11 @@ Public Class MascotLog
                 m_twLogFile = Nothing
             End Try
         End If
-        If Not m_swEventLog Is Nothing Then
+        If Not m_srEventLog Is Nothing Then
             Try
-                m_swEventLog.Close()
+                m_srEventLog.Close()
             Finally
-                m_swEventLog = Nothing
+                m_srEventLog = Nothing
             End Try
         End If
         If Not m_fsLogFile Is Nothing Then
@@ -574,11 +574,11 @@ Public Class MascotLog
             Throw New ApplicationException("Mascot Daemon log file not opened in read mode")
         End If
 
-        If m_swEventLog Is Nothing Then
+        If m_srEventLog Is Nothing Then
             Me.OpenForReading()
         End If
-        If Not m_swEventLog Is Nothing Then
-            Return m_swEventLog.ReadLine()
+        If Not m_srEventLog Is Nothing Then
+            Return m_srEventLog.ReadLine()
         Else
             Return Nothing
         End If
@@ -607,7 +607,7 @@ Public Class MascotLog
 
     ''' <summary>
     ''' The writer may keep the file open, so it is opened with FileShare.ReadWrite. A missing
-    ''' file leaves m_swEventLog as Nothing, so EndOfStream then returns True and ReadLine
+    ''' file leaves m_srEventLog as Nothing, so EndOfStream then returns True and ReadLine
     ''' returns Nothing. The first line is a header and is always skipped.
     ''' </summary>
     Private Sub OpenForReading()
@@ -620,18 +620,18 @@ Public Class MascotLog
         Try
             If File.Exists(sFullPath) Then
                 m_fsLogFile = New FileStream(sFullPath, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                m_swEventLog = New StreamReader(m_fsLogFile)
-                m_swEventLog.ReadLine() ' ditch the headers
+                m_srEventLog = New StreamReader(m_fsLogFile)
+                m_srEventLog.ReadLine() ' ditch the headers
 
                 If (New FileInfo(sFullPath).Length > 2048) Then
                     ' No point in reading the whole log file
-                    m_swEventLog.BaseStream.Seek(-1536, SeekOrigin.End)
+                    m_srEventLog.BaseStream.Seek(-1536, SeekOrigin.End)
                     ' The reader has already buffered data from the start of the file. Without
                     ' discarding it, the reads after the seek would return that stale text.
-                    m_swEventLog.DiscardBufferedData()
+                    m_srEventLog.DiscardBufferedData()
 
                     ' The seek probably gave as a line fragment, so read to the next one.
-                    m_swEventLog.ReadLine()
+                    m_srEventLog.ReadLine()
                 End If
             End If
         Catch ex As Exception
