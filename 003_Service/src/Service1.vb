@@ -504,7 +504,7 @@ InitError:
 
         Dim s As String
 
-        If System.Threading.Interlocked.CompareExchange(g_iServiceSyncPoint, 1, CInt(False)) <> CInt(False) Or ShuttingDown Then Exit Sub
+        If System.Threading.Interlocked.CompareExchange(g_iServiceSyncPoint, 1, 0) <> 0 Or ShuttingDown Then Exit Sub
 
         Try
 
@@ -608,7 +608,7 @@ InitError:
             End If
 
         Finally
-            System.Threading.Interlocked.Exchange(g_iServiceSyncPoint, CInt(False))
+            System.Threading.Interlocked.Exchange(g_iServiceSyncPoint, 0)
         End Try
 
     End Sub

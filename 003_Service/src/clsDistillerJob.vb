@@ -98,9 +98,9 @@ InitialiseDistiller_error:
         Dim file_size As Integer
         Dim sample_number As Integer
         Dim sample As Short
-        ' #1/1/2001 1:01:01 AM# marks "unset" throughout this class. Dates are copied only when
+        ' dtYearZero marks "unset" throughout this class. Dates are copied only when
         ' they are later than it.
-        Dim size_checked As DateTime = #1/1/2001 1:01:01 AM#
+        Dim size_checked As DateTime = dtYearZero
 
         System.Console.WriteLine(Now() & " " & uID & " Enter CreateNewDistillerEntries")
         CreateNewDistillerEntries = 0
@@ -132,7 +132,7 @@ InitialiseDistiller_error:
             file_name = t_CurrentFile.file_name
             file_comment = GetFieldOrDefault(t_CurrentFile.file_comment, "")
             file_size = GetFieldOrDefault(t_CurrentFile.file_size, 0)
-            size_checked = GetFieldOrDefault(t_CurrentFile.size_checked, #1/1/2001 1:01:01 AM#)
+            size_checked = GetFieldOrDefault(t_CurrentFile.size_checked, dtYearZero)
             intermediate = GetFieldOrDefault(t_CurrentFile.intermediate, "")
 
             Using MDBase As New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
@@ -159,7 +159,7 @@ InitialiseDistiller_error:
                             .file_size = file_size
                         End If
 
-                        If size_checked > #1/1/2001 1:01:01 AM# Then
+                        If size_checked > dtYearZero Then
                             .size_checked = size_checked
                         End If
 
@@ -314,7 +314,7 @@ InitialiseDistiller_error:
                     ' For example, with "Mascot Version 2.2.07", InStr gives 8 and Len gives 21,
                     ' so Right keeps 21 - 8 - 7 = 6 characters, "2.2.07", and Val of that is 2.2.
                     ' If the request fails, sResult stays empty and every later Val(sResult) test
-                    ' is 0, so the older-server branches at 337, 373 and 380 are taken.
+                    ' is 0, so the older-server branches below are taken.
                     sResult = Right(sResult, Len(sResult) - InStr(sResult, "Version") - 7)
 
                     mascotVersion = Split(sResult, ".")
@@ -787,7 +787,7 @@ InitialiseDistiller_error:
 
                             Else
                                 g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1123) Empty MGF from Mascot Distiller (check parameters)", t_CurrentResult)
-                                t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                                t_CurrentFile.next_action = dtYearZero
                                 If Not TryToUpdateRow(file_table, t_CurrentFile) Then
                                     ServiceDistiller = AbandonDistiller()
                                     Exit Function
@@ -799,7 +799,7 @@ InitialiseDistiller_error:
                             End If
                         Else
                             g_Log.AddEvent(eError, uID, task_label, my_data_file, "(MDS1124) No data from Mascot Distiller (check parameters)", t_CurrentResult)
-                            t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                            t_CurrentFile.next_action = dtYearZero
                             If Not TryToUpdateRow(file_table, t_CurrentFile) Then
                                 ServiceDistiller = AbandonDistiller()
                                 Exit Function
@@ -811,7 +811,7 @@ InitialiseDistiller_error:
                         ' With merged data files, the row's next_action is reset to the unset date
                         ' whatever the outcome above.
                         If merge_data_files Then
-                            t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                            t_CurrentFile.next_action = dtYearZero
                             If Not TryToUpdateRow(file_table, t_CurrentFile) Then
                                 ServiceDistiller = AbandonDistiller()
                                 Exit Function
@@ -844,7 +844,7 @@ InitialiseDistiller_error:
             ' For this error code the file row is rescheduled after no_data_delay. Any other error
             ' pauses the task.
             If lErrNumber = -2147219416 Then   ' Mascot server not responding
-                t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+                t_CurrentFile.next_action = dtYearZero
                 Using MDBase As New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
 
                     Dim file_table As New DaemonFileTable(MDBase, uID)

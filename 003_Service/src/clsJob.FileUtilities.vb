@@ -318,7 +318,7 @@ HandleError:
 
         g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, my_data_file, "(MDS1166) Abandoning search", t_CurrentResult)
         ' A fixed past date is written to next_action before the row is saved.
-        t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+        t_CurrentFile.next_action = dtYearZero
 
         ' Update record in DaemonFile table
         Using dbMascot As MascotDBConnection = New MascotDBConnection(strADOConnect, iOdbcDbEngine)

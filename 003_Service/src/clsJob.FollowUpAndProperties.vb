@@ -105,7 +105,7 @@ Partial Friend Class clsJob
 
         ' Stays at this value unless repeat rescheduling sets it below; it is written to the file
         ' row at the end.
-        next_action = New Date(631139076610000000) 'the beginning of time
+        next_action = dtYearZero 'the beginning of time
         proceed = True
         proceedQuery = True
         discarded = False
@@ -119,13 +119,13 @@ Partial Friend Class clsJob
             FileOpen(fnum, strBuf, OpenMode.Output)
             ' Writes multipart form-data parts. The vbCrLf plus PrintLine's own newline gives the
             ' blank line that ends each part's headers.
-            PrintLine(fnum, "-----------------------------gc0p4Jq49782jU35Frq980")
+            PrintLine(fnum, "--" & strBoundary)
             PrintLine(fnum, "Content-Disposition: form-data; name=""INTERMEDIATE""" & vbCrLf)
             PrintLine(fnum, results_file)
             Dim user_parameters As String
             If GetHttpDocWithLogin(task_mascot_url, "client.pl?user_params&task_id=" & t_CurrentFile.mascot_task_id, user_parameters) Then
                 If user_parameters <> "" Then
-                    PrintLine(fnum, "-----------------------------gc0p4Jq49782jU35Frq980")
+                    PrintLine(fnum, "--" & strBoundary)
                     PrintLine(fnum, "Content-Disposition: form-data; name=""QUE""" & vbCrLf)
                     PrintLine(fnum, user_parameters)
                 End If
@@ -177,7 +177,7 @@ Partial Friend Class clsJob
                 ' proceedQuery stays True only if no query passed.
                 If (score = 0) Or (lQuery = -1) Or (score < Prot_score) Then
                     proceed = False
-                    PrintLine(fnum, "-----------------------------gc0p4Jq49782jU35Frq980")
+                    PrintLine(fnum, "--" & strBoundary)
                     PrintLine(fnum, "Content-Disposition: form-data; name=""QUE""" & vbCrLf)
                     PrintLine(fnum, sValue)
                 Else

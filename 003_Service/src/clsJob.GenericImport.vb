@@ -376,7 +376,7 @@ Partial Friend Class clsJob
             ' retry.
             If upload_path = "" Then
                 ' No data - retry a while later
-                t_CurrentFile.next_action = New DateTime(2001, 1, 1, 1, 1, 1)
+                t_CurrentFile.next_action = dtYearZero
                 Using con As New MascotDBConnection(strADOConnect, iOdbcDbEngine)
                     Dim tblFiles As New DaemonFileTable(con, uID)
                     If Not TryToUpdateRow(tblFiles, t_CurrentFile) Then

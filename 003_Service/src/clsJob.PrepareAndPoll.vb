@@ -364,7 +364,7 @@ Partial Class clsJob
 
         If PleasePause Then
             ' The flag is cleared before PauseTask so the pause request is acted on once.
-            my_job_searching = False 'try this for CBE bug
+            my_job_searching = False
             PleasePause = False
             PauseTask()
             Exit Sub

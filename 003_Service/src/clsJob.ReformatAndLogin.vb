@@ -472,7 +472,7 @@ L0:
         If Not (sessionID = "" Or MascotSecurityEnabled = False) Then
             'if we have already logged in, just check that Mascot has not timed out and forgotten us
             sAckResponse = ""
-            If GetHttpDocWrapper(ServerUrl & "login.pl?display=nothing&onerrdisplay=nothing&action=ispermitted&sessionID=" & sessionID & "&sectask=" & 19, True, sAckResponse, "Mascot Daemon Engine") Then
+            If GetHttpDocWrapper(ServerUrl & "login.pl?display=nothing&onerrdisplay=nothing&action=ispermitted&sessionID=" & sessionID & "&sectask=" & SECTASK_DAEMONCLIENT, True, sAckResponse, "Mascot Daemon Engine") Then
                 ' The reply must contain all three keys and the current session ID. Otherwise the
                 ' session is taken as expired and a fresh login is attempted.
                 If ((InStr(sAckResponse, "error=") = 0) Or (InStr(sAckResponse, "errorstring=") = 0) Or (InStr(sAckResponse, "sessionID=") = 0) Or (InStr(sAckResponse, sessionID) = 0)) Then
@@ -563,7 +563,7 @@ L0:
         ' returns True.
         If Not (sessionID = "" Or MascotSecurityEnabled = False) Then
             'if we have already logged in, just check that Mascot has not timed out and forgotten us
-            If GetHttpDocWrapper(sURL & "login.pl?display=nothing&onerrdisplay=nothing&action=ispermitted&sessionID=" & sessionID & "&sectask=" & 19, bSilent, sAckResponse, "Mascot Daemon Engine") Then
+            If GetHttpDocWrapper(sURL & "login.pl?display=nothing&onerrdisplay=nothing&action=ispermitted&sessionID=" & sessionID & "&sectask=" & SECTASK_DAEMONCLIENT, bSilent, sAckResponse, "Mascot Daemon Engine") Then
                 ' The same reply test as in GetHttpDocWithLogin applies, but here a failed test
                 ' returns False instead of logging in again.
                 If ((InStr(sAckResponse, "error=") = 0) Or (InStr(sAckResponse, "errorstring=") = 0) Or (InStr(sAckResponse, "sessionID=") = 0) Or (InStr(sAckResponse, sessionID) = 0)) Then

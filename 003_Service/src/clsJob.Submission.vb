@@ -178,9 +178,7 @@ MakeMime_Error:
             Exit Sub
         End If
 
-        ' The closing delimiter is spelled out in full rather than built from strBoundary, so it
-        ' must be edited together with that constant: it has to read "--" & strBoundary & "--".
-        Dim sTail As String = vbCrLf & "-----------------------------gc0p4Jq49782jU35Frq980--" & ControlChars.CrLf
+        Dim sTail As String = vbCrLf & "--" & strBoundary & "--" & ControlChars.CrLf
         ' No byte-order mark, so the byte counts used for Content-Length match what is written.
         Dim utf8enc8 As UTF8Encoding = New UTF8Encoding(False)
         Dim bByteHead As Byte() = utf8enc8.GetBytes(strMime)

@@ -378,8 +378,8 @@ ErrHandler:
             Else
                 t_CurrentResult.task_UID = uID
                 t_CurrentResult.input_data_file = UNCPath.GetUNCPath(my_data_path).UNCName
-                t_CurrentResult.returned = #1/1/2001 1:01:01 AM#
-                t_CurrentResult.submitted = #1/1/2001 1:01:01 AM#
+                t_CurrentResult.returned = dtYearZero
+                t_CurrentResult.submitted = dtYearZero
                 If auto_print Then
                     t_CurrentResult.auto_print = True
                 Else
@@ -492,7 +492,7 @@ L0:
         ' When merging, files are not submitted one by one. The file row is only updated here, and
         ' the merge happens once BatchPrep runs out of files.
         If merge_data_files Then
-            t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+            t_CurrentFile.next_action = dtYearZero
             Using mascotDbConnection = New MascotDBConnection(strADOConnect, iOdbcDbEngine)
                 Dim files = New DaemonFileTable(mascotDbConnection, uID)
                 If Not TryToUpdateRow(files, t_CurrentFile) Then
@@ -532,7 +532,7 @@ L0:
                 End Select
             End If
 
-            t_CurrentFile.next_action = #1/1/2001 1:01:01 AM#
+            t_CurrentFile.next_action = dtYearZero
             Using mascotDbConnection = New MascotDBConnection(strADOConnect, iOdbcDbEngine)
                 Dim files = New DaemonFileTable(mascotDbConnection, uID)
 

@@ -96,7 +96,7 @@ Partial Friend Class clsJob
 							' are parked by the sentinel, so only files that appear later are
 							' processed.
 							If FirstTime And new_files_only Then
-								.next_action = #1/1/2001 1:01:01 AM#
+								.next_action = dtYearZero
 							Else
 								.next_action = Now
 								If Directory.Exists(fileuri) Then
@@ -141,7 +141,7 @@ Partial Friend Class clsJob
 						.task_UID = uID
 						.file_name = fp
 						If FirstTime And new_files_only Then
-							.next_action = #1/1/2001 1:01:01 AM#
+							.next_action = dtYearZero
 						Else
 							.next_action = Now
 							If Directory.Exists(fileuri) Then
@@ -177,7 +177,7 @@ MonitorPrepOut:
 			For Each aFile As DaemonFileRow In tblFile
 				' Rows whose next_action is at or before this fixed sentinel date are parked and
 				' never chosen; only later dates are candidates.
-				If aFile.next_action.Value > #1/1/2001 1:01:01 AM# Then
+				If aFile.next_action.Value > dtYearZero Then
 					Dim changetime As Date = System.DateTime.Now
 					Dim checktime As DateTime = changetime
 					If aFile.size_checked IsNot Nothing Then
@@ -237,7 +237,7 @@ MonitorPrepExit:
             tblFile.Reload()
 
             For Each afile As DaemonFileRow In tblFile
-                If afile.next_action > #1/1/2001 1:01:01 AM# Then
+                If afile.next_action > dtYearZero Then
                     If (Utilities.GetFieldOrDefault(afile.intermediate, "") > "") _
                      Or (Utilities.GetFieldOrDefault(afile.peak_list, "") > "") Then
                         next_class_action = CType(afile.next_action, Date)
@@ -258,7 +258,7 @@ MonitorPrepExit:
                         Else
                             Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", _
                              "(MDS1156) " & afile.file_name & " does not exist", False)
-                            afile.next_action = #1/1/2001 1:01:01 AM#
+                            afile.next_action = dtYearZero
                             If TryToUpdateRow(tblFile, afile) = False Then
                                 ' Exiting here skips the cap, leaving next_class_action one day
                                 ' ahead.
@@ -300,7 +300,7 @@ FollowPrepErr:
 			tblFile.Reload()
 
 			For Each afile As DaemonFileRow In tblFile
-				If afile.next_action > #1/1/2001 1:01:01 AM# Then
+				If afile.next_action > dtYearZero Then
 					If (import_filter = "ABSciexMSDC") And Right(UCase(afile.file_name), 5) <> ".WIFF" Then
 						BatchPrep = True
 						next_class_action = CType(afile.next_action, Date)
@@ -314,7 +314,7 @@ FollowPrepErr:
 					Else
 						Utilities.g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, " ", _
 						 "(MDS1157) " & afile.file_name & " does not exist or is empty", False)
-						afile.next_action = #1/1/2001 1:01:01 AM#
+						afile.next_action = dtYearZero
 						If TryToUpdateRow(tblFile, afile) = False Then
 							Exit Function
 						End If
