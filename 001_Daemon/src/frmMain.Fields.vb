@@ -11,7 +11,6 @@ Imports System.Collections.Generic
 Imports System.Net.Http
 Imports System.Net.Http.Headers
 
-Imports Daemon.MascotDaemonLib.Utils
 
 Partial Friend Class frmMain
     Inherits System.Windows.Forms.Form

@@ -1,5 +1,4 @@
 Imports System.Data.Odbc
-Imports MascotLib.OdbcHelper
 Imports MascotDataAccess
 Imports System.Xml
 Imports System.IO

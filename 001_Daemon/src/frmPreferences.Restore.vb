@@ -6,11 +6,7 @@ Imports System.Data.Odbc
 Imports System.Collections.Generic
 Imports System.IO
 Imports System.Text
-Imports MascotDaemonLib
-Imports MascotDaemonLib.MascotDaemonFile
-Imports MascotDaemonLib.MascotToolsFile
-Imports MascotDaemonLib.MascotToolsFile.MascotToolFile
-Imports Daemon.modCollectionExtn
+Imports MascotLib
 
 Partial Friend Class frmPreferences
     Inherits System.Windows.Forms.Form

@@ -3,8 +3,7 @@ Option Explicit On
 
 Imports System.ComponentModel
 Imports System.IO
-Imports Matrix.MascotDaemonLib.InstrumentSettings
-Imports Matrix.MascotDaemonLib
+Imports MascotLib
 Imports System.Windows.Forms.Design
 
 Partial Friend Class frmPreferences

@@ -1,7 +1,7 @@
 Imports System.Xml
 Imports matrix_science.mascot_daemon
-Imports MascotDaemonLib
-Imports MascotDaemonDataAccess
+Imports MascotLib
+Imports MascotDataAccess
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Friend Class frmSampleMap
     Inherits System.Windows.Forms.Form

@@ -4,7 +4,6 @@ Imports System.IO
 Imports MascotLib
 Imports MascotLib.Utilities
 Imports MascotLib.MascotLog.eEventLevel
-Imports MascotLib.DaemonTaskInfo
 Imports System.Runtime.InteropServices
 Imports mdroapi
 Imports mdroapi.DataSource

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports MascotLib
 Imports System.ServiceProcess
-Imports MascotDaemonDataAccess
+Imports MascotDataAccess
 Imports Microsoft.Win32
 
 

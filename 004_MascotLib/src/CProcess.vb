@@ -5,9 +5,7 @@ Imports System.Data
 Imports System.ComponentModel
 Imports System.Net
 
-Imports MascotDatDefLib
-Imports MascotDaemonDataAccess
-Imports MascotDefines
+Imports MascotDataAccess
 
 Public Class HttpRequestResponse
     Private URI As String
