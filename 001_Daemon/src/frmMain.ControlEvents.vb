@@ -284,7 +284,7 @@ Partial Friend Class frmMain
 
         cboTaskFUTask.Items.Clear()
         ' Value -1 marks "no follow-up task" and stays at index 0, the fallback selection.
-        cboTaskFUTask.Items.Add(New ComboItemDataInt("--- None ---", CType(-1, Integer)))
+        cboTaskFUTask.Items.Add(New ComboItemDataInt("--- None ---", -1))
 
         Using NewMascotDBConnection = New MascotDataAccess.MascotDBConnection(strADOConnect, iOdbcDbEngine)
             Try
@@ -354,7 +354,7 @@ Partial Friend Class frmMain
         With cboTaskStartAfter
             ' The placeholder carries -1 so the list is never empty and the selection code below
             ' always has an index 0.
-            If .Items.Count = 0 Then .Items.Add(New ComboItemDataInt("No running batch tasks", CType(-1, Integer)))
+            If .Items.Count = 0 Then .Items.Add(New ComboItemDataInt("No running batch tasks", -1))
         End With
 
         iItemFound = cboTaskStartAfter.FindString(LastItem)

@@ -343,8 +343,8 @@ Partial Friend Class frmMain
                     Dim qs_path As String
                     ' A utility is listed only if its preference holds a path to an existing file.
                     ' If it has no description, its name is used as the label.
-                    For Each sUtil In CType(oUtilXmlAccess.UtilityNames(), IEnumerable)
-                        qs_description = CType(oUtilXmlAccess.description(sUtil), String)
+                    For Each sUtil In oUtilXmlAccess.UtilityNames()
+                        qs_description = oUtilXmlAccess.description(sUtil)
                         If qs_description = "" Then
                             qs_description = sUtil
                         End If

@@ -132,7 +132,7 @@ Friend Class frmOptionsGeneric
                             ' When several enum values match the stored value, the last one is
                             ' selected. With no match, the first item stays selected. An enum with
                             ' no entries makes setting SelectedIndex to 0 throw.
-                            If CBool(x.Attributes.GetNamedItem("value").Value = xNode.SelectSingleNode("ddiu:value", m_NsMgr).InnerText) = True Then
+                            If x.Attributes.GetNamedItem("value").Value = xNode.SelectSingleNode("ddiu:value", m_NsMgr).InnerText Then
                                 intSelectedIndex = Me.cboDataImport(dCount).Items.Count - 1
                             End If
                         Next
@@ -153,7 +153,7 @@ Friend Class frmOptionsGeneric
 
                         ' Only the exact lowercase text "true" ticks the box, and any other value
                         ' leaves it clear. OK writes back "true" or "false".
-                        If CBool(xNode.SelectSingleNode("ddiu:value", m_NsMgr).InnerText = "true") = True Then
+                        If xNode.SelectSingleNode("ddiu:value", m_NsMgr).InnerText = "true" Then
                             Me.chkDataImport(dCount).Checked = True
                         End If
 
@@ -471,7 +471,7 @@ Friend Class frmOptionsGeneric
                     Next
                     Me.cboDataImport(i).SelectedIndex = intSelectedIndex
                 Case "checkbox"
-                    If CBool(strDataDefault = "true") = True Then
+                    If strDataDefault = "true" Then
                         Me.chkDataImport(i).Checked = True
                     Else
                         Me.chkDataImport(i).Checked = False

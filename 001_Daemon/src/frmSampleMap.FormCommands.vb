@@ -321,7 +321,7 @@ Partial Friend Class frmSampleMap
             dOutlierSigLev = Val(frmSampleMapSettings.txtOutlierSigLev.Text)
             bOutputUnique = frmSampleMapSettings.chkOutputUnique.Checked
 
-            bOutputAvergeIntensity = CBool(frmSampleMapSettings.chkOutputAverage.Checked)
+            bOutputAvergeIntensity = frmSampleMapSettings.chkOutputAverage.Checked
 
 
             Select Case frmSampleMapSettings.cboAveragePeptideSelection.SelectedIndex

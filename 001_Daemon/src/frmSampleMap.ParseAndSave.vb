@@ -325,7 +325,7 @@ Partial Friend Class frmSampleMap
                         Dim pepVarMods As String = currentrow(colIndex("pep_var_mod_pos"))
                         ' An unmodified peptide gets a key in the same dotted shape as a position
                         ' string, with one zero per residue. Example: PEPTIDE gives "0.0000000.0".
-                        If pepVarMods = "" Then pepVarMods = "0." & New String("0"c, CInt(sPepSeq.Length)) & ".0"
+                        If pepVarMods = "" Then pepVarMods = "0." & New String("0"c, sPepSeq.Length) & ".0"
 
                         If branch.Nodes(pepVarMods) Is Nothing Then
                             branch = branch.Nodes.Add(pepVarMods, "")
