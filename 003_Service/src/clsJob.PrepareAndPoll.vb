@@ -390,7 +390,7 @@ Partial Class clsJob
         strParams = Split(taskpar, strcommand)
         If IsArray(strParams) Then
             If UBound(strParams) > -1 Then
-                taskpar = CType(strParams(0), String)
+                taskpar = strParams(0)
             End If
         End If
         If InStr(taskpar, "=") > 0 Then

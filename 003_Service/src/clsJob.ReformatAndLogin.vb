@@ -44,12 +44,12 @@ Partial Friend Class clsJob
                         End If
                         If UBound(sParts) > 0 Then 'second element should be a charge number (plus or whatever)
                             'ignore any more columns
-                            If ((Val(sParts(CShort(0))) > 0) And (Val(sParts(CShort(1))) > 0)) Then
+                            If ((Val(sParts(0)) > 0) And (Val(sParts(1)) > 0)) Then
                                 objOutTS.WriteLine("BEGIN IONS")
                                 objOutTS.WriteLine("TITLE=" & s)
-                                dblMassThisCharge = Val(sParts(CShort(0)))
+                                dblMassThisCharge = Val(sParts(0))
                                 If UBound(sParts) >= 1 Then
-                                    intChargeThisCharge = Val(sParts(CShort(1)))
+                                    intChargeThisCharge = Val(sParts(1))
                                 Else
                                     intChargeThisCharge = 0
                                 End If
@@ -118,7 +118,7 @@ Partial Friend Class clsJob
                             sParts = Split(sText, " ", 3)
                         End If
                         If UBound(sParts) > 1 Then
-                            If ((Val(sParts(CShort(0))) > 0) And (Val(sParts(CShort(2))) > 0)) Then
+                            If ((Val(sParts(0)) > 0) And (Val(sParts(2)) > 0)) Then
                                 objOutTS.WriteLine("BEGIN IONS")
                                 ' The counter makes each title in one file distinct.
                                 objOutTS.WriteLine("TITLE=" & s & " (query " & iSpectrumCounter & ")")
@@ -369,7 +369,7 @@ L0:
         ' error and returns False.
         Dim i As Int16
         sLines = Split(sResponse, sEOL, -1, CompareMethod.Binary)
-        ReDim spoofable(CShort(0))
+        ReDim spoofable(0)
         If IsArray(sLines) Then
             For i = 0 To UBound(sLines)
                 'Response contains one line for each available account, with the quoted fields
@@ -532,9 +532,9 @@ L0:
                 ' The match is copied to index 0 and the array truncated, so spoofable ends with
                 ' exactly one element: the matched account, or a blank one in every other case.
                 spoofable(0) = spoofable(iSpoofIndex)
-                ReDim Preserve spoofable(CShort(0))
+                ReDim Preserve spoofable(0)
             Else
-                ReDim spoofable(CShort(0))
+                ReDim spoofable(0)
                 spoofable(0).user_email = ""
                 spoofable(0).user_full_name = ""
                 spoofable(0).user_id = 0
@@ -542,7 +542,7 @@ L0:
                 spoofable(0).user_type = 0
             End If
         Else
-            ReDim spoofable(CShort(0))
+            ReDim spoofable(0)
             spoofable(0).user_email = ""
             spoofable(0).user_full_name = ""
             spoofable(0).user_id = 0
