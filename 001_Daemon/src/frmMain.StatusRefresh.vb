@@ -124,8 +124,8 @@ Partial Friend Class frmMain
         ' re-enter here; the flag is cleared only in the Finally block.
         If Interlocked.CompareExchange(m_iInStatusRefresh, 1, 0) <> 0 Then Exit Sub
 
-        Dim savedCusor As Cursor
-        savedCusor = Me.Cursor
+        Dim savedCursor As Cursor
+        savedCursor = Me.Cursor
         Me.Cursor = Cursors.WaitCursor
 
         Try
@@ -282,7 +282,7 @@ Partial Friend Class frmMain
             Next ' supple
 
             ' Update the result listview if required.
-            Dim NOW As DaemonResultTable
+            Dim results As DaemonResultTable
             Dim result_string() As String
             Dim res_num As Long
 
@@ -290,13 +290,13 @@ Partial Friend Class frmMain
             If Microsoft.VisualBasic.Left(tvwStatus.SelectedNode.Name, 4) = "task" And Not tvwStatus.SelectedNode.IsExpanded Then
                 ' Display Progress
                 Using DBConnect2 = New MascotDBConnection(strADOConnect, iOdbcDbEngine)
-                    NOW = New MascotLib.DaemonResultTable(DBConnect2)
+                    results = New MascotLib.DaemonResultTable(DBConnect2)
                     result_string = Split(tvwStatus.SelectedNode.Name, "_")
-                    res_num = NOW.LoadResultsForTask(result_string(1))
+                    res_num = results.LoadResultsForTask(result_string(1))
                     If lvwStatus.Items.Count <> res_num Then
                         tvwStatus_AfterSelect(tvwStatus, New TreeViewEventArgs(tvwStatus.SelectedNode))
                     End If
-                    NOW = Nothing
+                    results = Nothing
                 End Using
             ElseIf Microsoft.VisualBasic.Left(tvwStatus.SelectedNode.Name, 6) = "result" Then
                 ' If the task is running then re-load the results listview
@@ -321,7 +321,7 @@ Partial Friend Class frmMain
 
             ' The cursor is restored before the engine check so any prompt appears with the normal
             ' cursor.
-            Me.Cursor = savedCusor
+            Me.Cursor = savedCursor
 
             If Not IsCmdArgSet(CmdArgs, "-debug") And Not ExitGUI Then
                 ' Call the service "blip" function. We supress mail sending here, as reports are not generated
@@ -345,7 +345,7 @@ Partial Friend Class frmMain
 
         Catch
         Finally
-            Me.Cursor = savedCusor
+            Me.Cursor = savedCursor
             Interlocked.Exchange(m_iInStatusRefresh, 0)
         End Try
     End Sub

@@ -503,7 +503,7 @@ Partial Friend Class frmPreferences
         ' Now populate the restored tables from the XML file
         ' we're half-way there at least!
 
-        Dim bAddNoBackslashEscapes As Boolean = False 'for writing records back to mySQL db we need to add "no backslash esacapes" to connection string
+        Dim bEscapeBackslashes As Boolean = False 'set when a mySQL server's sql_mode leaves out NO_BACKSLASH_ESCAPES
 
         If iOdbcDbEngine = 5 Then 'VistaDB has different syntax for connecting to database
             Using myConnection As VistaDB.Provider.VistaDBConnection = New VistaDB.Provider.VistaDBConnection(strADOConnect)
@@ -514,7 +514,7 @@ Partial Friend Class frmPreferences
                 myCommand.CommandType = CommandType.Text
                 ' VistaDB always gets False here, since the escape flag is set only in the MySQL
                 ' branch.
-                If Not PopulateTables(myCommand, bAddNoBackslashEscapes, sFileName) Then
+                If Not PopulateTables(myCommand, bEscapeBackslashes, sFileName) Then
                     MsgBox("There was an error when trying to restore the task database, which may be incomplete or unusable.", , "Mascot Daemon")
                 End If
                 ' In both branches this insert runs whether or not PopulateTables succeeded.
@@ -536,10 +536,10 @@ Partial Friend Class frmPreferences
                     Dim sSQL_Mode As String = myCommand.ExecuteScalar
                     ' An empty sql_mode also causes the flag to be set.
                     If Not sSQL_Mode.Contains("NO_BACKSLASH_ESCAPES") Then
-                        bAddNoBackslashEscapes = True
+                        bEscapeBackslashes = True
                     End If
                 End If
-                If Not PopulateTables(myCommand, bAddNoBackslashEscapes, sFileName) Then
+                If Not PopulateTables(myCommand, bEscapeBackslashes, sFileName) Then
                     MsgBox("There was an error when trying to restore the task database, which may be incomplete or unusable.", , "Mascot Daemon")
                 End If
                 modGlobal.SimpleSQLExecute(myCommand, String.Format("insert into Mascot_Daemon_DB_ver(sVersion) values ('{0}')", MascotDataAccess.MascotDBConnection.CurrentDBVersion))

@@ -15,7 +15,7 @@ Partial Friend Class frmPreferences
     ''' False after showing a message on the first failure; rows already inserted are not removed
     ''' here.
     ''' </summary>
-    Private Function PopulateTables(ByRef command As Object, ByVal m_EscapeBackSlashes As Boolean, ByVal sFileName As String) As Boolean
+    Private Function PopulateTables(ByRef command As Object, ByVal bEscapeBackslashes As Boolean, ByVal sFileName As String) As Boolean
 
         Dim ds As DataSet = New DataSet("TaskDbDataSet")
         Using fs As New FileStream(sFileName, FileMode.Open)
@@ -95,7 +95,7 @@ Partial Friend Class frmPreferences
                                     ' Quotes are doubled before any backslash escaping, and both
                                     ' happen before the outer quotes are added.
                                     sTemp.Replace("'", "''")
-                                    If m_EscapeBackSlashes Then
+                                    If bEscapeBackslashes Then
                                         sTemp.Replace("\", "\\")
                                     End If
                                     sTemp.Insert(0, "'")

@@ -262,11 +262,11 @@ Partial Friend Class frmSampleMap
 
             ' This first pass counts the ticked rows so the progress text can show "file n of
             ' total".
-            Dim iRowsCheckedCount As Integer = 0
-            Dim iRowCounter As Integer = 0
+            Dim iRowNumber As Integer = 0
+            Dim iRowsChecked As Integer = 0
             For Each dgvR As DataGridViewRow In searchDGV.Rows
                 If CBool(dgvR.Cells("Include").Value) Then
-                    iRowCounter += 1
+                    iRowsChecked += 1
                 End If
             Next
 
@@ -278,9 +278,9 @@ Partial Friend Class frmSampleMap
 
                 If CBool(datagridrow.Cells("Include").Value) Then
 
-                    iRowsCheckedCount += 1
+                    iRowNumber += 1
 
-                    m_frmProgress.lblSampleMapProgress.Text = "Parsing quantitation results, file " & iRowsCheckedCount & " of " & iRowCounter
+                    m_frmProgress.lblSampleMapProgress.Text = "Parsing quantitation results, file " & iRowNumber & " of " & iRowsChecked
 
                     Application.DoEvents()
 
