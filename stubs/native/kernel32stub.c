@@ -1,5 +1,5 @@
 /*
- * Stand-in for the kernel32.dll functions the engine declares (003_Service modGlobal.vb):
+ * Stand-in for the kernel32.dll functions the engine declares (Service modGlobal.vb):
  * FindFirstChangeNotificationA (the Declare's alias), FindNextChangeNotification, FindCloseChangeNotification and
  * WaitForSingleObject, done on Linux with inotify. A handle is signalled by a change that fits
  * the notify filter and stays so until FindNextChangeNotification; with bWatchSubtree the

@@ -1,5 +1,5 @@
 /*
- * Stand-in for mpr.dll WNetGetUniversalNameW (004_MascotLib MascotDaemon.vb, UNCPath), done on
+ * Stand-in for mpr.dll WNetGetUniversalNameW (MascotLib MascotDaemon.vb, UNCPath), done on
  * Linux: a path on a mounted SMB share (mount source //server/share) gets its universal name
  * //server/share/rest; any other path is local, answered ERROR_NOT_CONNECTED so UNCPath keeps it.
  * The path comes in UTF-16 (the DllImport's CharSet.Unicode); the names go out in UTF-8, as
