@@ -308,7 +308,7 @@ Partial Friend Class frmPreferences
 
             ' Index 5 matches the VistaDB entry in cboOdbcDbEngine. The connection is not opened
             ' here because Fill opens and closes a closed connection itself.
-            If iOdbcDbEngine = 5 Then 'VistaDB has a different syntax for connecting to and backing up the database
+            If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.VistaDB Then 'VistaDB has a different syntax for connecting to and backing up the database
                 Using myConnection As VistaDB.Provider.VistaDBConnection = New VistaDB.Provider.VistaDBConnection(strADOConnect)
                     Dim myCommand As Object = New VistaDB.Provider.VistaDBCommand()
                     myCommand.Connection = myConnection
@@ -425,7 +425,7 @@ Partial Friend Class frmPreferences
         ' OK, finally start dropping and restoring
         ' first empty the existing DB
 
-        If iOdbcDbEngine = 5 Then 'VistaDB has different syntax for connecting to database
+        If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.VistaDB Then 'VistaDB has different syntax for connecting to database
             Using myConnection As VistaDB.Provider.VistaDBConnection = New VistaDB.Provider.VistaDBConnection(strADOConnect)
                 myConnection.Open()
                 Dim sTable As String
@@ -453,7 +453,7 @@ Partial Friend Class frmPreferences
                         modGlobal.SimpleSQLExecute(myCommand, "DROP TABLE " & sTable)
                         ' For Oracle the public synonym of the same name is dropped too. If DROP
                         ' TABLE throws, that synonym is left in place.
-                        If iOdbcDbEngine = 3 Then
+                        If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.Oracle Then
                             modGlobal.SimpleSQLExecute(myCommand, "DROP PUBLIC SYNONYM " & sTable)
                         End If
                     Catch ex As Exception
@@ -470,7 +470,7 @@ Partial Friend Class frmPreferences
         ' to make sure all database code is run through regression tests on every application upgrade
         Try
 
-            If iOdbcDbEngine = 5 Then 'VistaDB has different syntax for connecting to database
+            If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.VistaDB Then 'VistaDB has different syntax for connecting to database
                 Using myConnection As VistaDB.Provider.VistaDBConnection = New VistaDB.Provider.VistaDBConnection(strADOConnect)
                     myConnection.Open()
                     If Not modGlobal.UpdateDbCreateNewTables(myConnection, iOdbcDbEngine) Then bFoundError = True
@@ -505,7 +505,7 @@ Partial Friend Class frmPreferences
 
         Dim bEscapeBackslashes As Boolean = False 'set when a mySQL server's sql_mode leaves out NO_BACKSLASH_ESCAPES
 
-        If iOdbcDbEngine = 5 Then 'VistaDB has different syntax for connecting to database
+        If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.VistaDB Then 'VistaDB has different syntax for connecting to database
             Using myConnection As VistaDB.Provider.VistaDBConnection = New VistaDB.Provider.VistaDBConnection(strADOConnect)
                 myConnection.Open()
                 ' populate the tables
@@ -529,7 +529,7 @@ Partial Friend Class frmPreferences
                 myCommand.CommandType = CommandType.Text
                 ' This check is MySQL only. The flag must be known before PopulateTables, which
                 ' receives it.
-                If iOdbcDbEngine = 2 Then
+                If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.mySQL Then
                     ' mySQL only. Need to check whether the server_setting "sql_mode" contains the setting "NO_BACKSLASH_ESCAPES".
                     ' If it doesn't, the connection string must add the option StmtExpr=1 when COM communication reads from or writes to the db.
                     myCommand.CommandText = "select @@SESSION.sql_mode"

@@ -52,7 +52,7 @@ Partial Friend Class frmPreferences
                 ' "where 1=2" returns no rows, only the column layout. Backup columns the table
                 ' lacks are then left out of the INSERT.
                 command.CommandText = "SELECT * FROM " & dt.TableName & " where 1=2"
-                If iOdbcDbEngine = 5 Then
+                If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.VistaDB Then
                     Dim da = New VistaDB.Provider.VistaDBDataAdapter(command)
                     Try
                         da.Fill(oldDt)
@@ -105,7 +105,7 @@ Partial Friend Class frmPreferences
                                     ' stripped and the text is joined from to_nclob pieces of up to
                                     ' 4000 characters, never splitting a doubled quote; for example,
                                     ' 9000 characters gives pieces of 4000, 4000 and 1000.
-                                    If Len(myString) > 4002 And iOdbcDbEngine = 3 Then
+                                    If Len(myString) > 4002 And iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.Oracle Then
                                         myString = Mid(myString, 2, Len(myString) - 2)
                                         Dim myStart As Integer = 1
                                         While myStart <= Len(myString)
@@ -119,7 +119,7 @@ Partial Friend Class frmPreferences
                                         ' Drops the trailing " || " left after the last piece.
                                         sb.Remove(sb.Length - 4, 4)
                                         sb.Append(", ")
-                                    ElseIf (iOdbcDbEngine = 1 Or iOdbcDbEngine = 3) Then
+                                    ElseIf (iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.SQLserver Or iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.Oracle) Then
                                         sb.AppendFormat("N{0}, ", myString)
                                     Else
                                         sb.AppendFormat("{0}, ", myString)
@@ -132,7 +132,7 @@ Partial Friend Class frmPreferences
                                     ' The date is written as yyyy/MM/dd HH:mm:ss. The TO_DATE mask
                                     ' below must match this format.
                                     Dim strTmp = String.Format("'{0}'", CDate(dr(dc.Ordinal).ToString()).ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
-                                    If iOdbcDbEngine = 3 Then
+                                    If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.Oracle Then
                                         strTmp = "TO_DATE(" & strTmp & ", 'YYYY/MM/DD HH24:MI:SS')"
                                     End If
                                     sb.AppendFormat("{0}, ", strTmp)

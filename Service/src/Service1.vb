@@ -318,7 +318,7 @@ Public Class Service1
         Using DB As New MascotDBConnection(strADOConnect, iOdbcDbEngine)
             db_version = DB.GetDBVersion()
         End Using
-        If db_version <> "2.5.0.5" Then
+        If db_version <> MascotDBConnection.CurrentDBVersion Then
             If db_version = "0.0" Then
                 strMsg = "Cannot retrieve data from current task database. Modify the connection settings or create a new database."
             Else

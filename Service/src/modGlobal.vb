@@ -390,7 +390,7 @@ Module modGlobal
 
             iOdbcDbEngine = ODBC.engine
 
-            If iOdbcDbEngine = 5 Then
+            If iOdbcDbEngine = MascotDataAccess.MascotDBConnection.eDbEngine.VistaDB Then
                 Dim sb As New StringBuilder
                 sb.Append("data source='")
                 sb.Append(ODBC.database)
