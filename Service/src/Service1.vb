@@ -384,14 +384,13 @@ InitError:
             Using connection As New MascotDBConnection(strADOConnect, iOdbcDbEngine)
 
                 Dim table As New DaemonTaskTable(connection)
-                Dim update_table As New DaemonTaskTable(connection)
 
                 table.Reload()
                 For Each row In table
                     If GetFieldOrDefault(row.action_response, "") = "Pending" And
                         GetFieldOrDefault(row.action_request, "") = "" Then
                         row.action_response = ""
-                        update_table.Update(row)
+                        table.Update(row)
                     End If
 
                     If row.task_status = "running" Or row.task_status = "paused" Or row.task_status = "new" Then
@@ -412,7 +411,7 @@ InitError:
                                     If Not IO.Directory.Exists(peak_cache_folder) Then
                                         row.task_status = "cancelled"
                                         strTaskStatus = "cancelled"
-                                        update_table.Update(row)
+                                        table.Update(row)
                                         g_Log.AddEvent(MascotLog.eEventLevel.eError, lTaskID, strTaskLabel, " ", "(MDS1174) Unable to create peak list cache folder " & peak_cache_folder)
                                     End If
                                 End If
