@@ -48,11 +48,7 @@ Partial Friend Class clsJob
                                 objOutTS.WriteLine("BEGIN IONS")
                                 objOutTS.WriteLine("TITLE=" & s)
                                 dblMassThisCharge = Val(sParts(0))
-                                If UBound(sParts) >= 1 Then
-                                    intChargeThisCharge = Val(sParts(1))
-                                Else
-                                    intChargeThisCharge = 0
-                                End If
+                                intChargeThisCharge = Val(sParts(1))
                                 If intChargeThisCharge > 0 Then
                                     ' Converts the singly protonated mass in a DTA file to m/z for
                                     ' the given charge with (MH + (z-1)*1.007276)/z, using the
