@@ -142,12 +142,7 @@ Public NotInheritable Class UNCPath
       If Assign(_local, _error = ERROR_NOT_CONNECTED) Then
         Try
           'The path is local or a drive letter that isn't connected to a network resource, use WMI
-          If Items Is Nothing Then
-            Dim MySearcher As New System.Management.ManagementObjectSearcher( _
-                New System.Management.ManagementScope(DirSepChar + DirSepChar + "." + DirSepChar + "root" + DirSepChar + "cimv2"), _
-                New System.Management.ObjectQuery("select Name, Path, Type from win32_share WHERE Type='0'"))
-            Items = MySearcher.Get()
-          End If
+          If Items Is Nothing Then LoadLocalShares()
           For Each mo As System.Management.ManagementObject In Items
             If UCase(Left(_origpath, Len(mo("Path")))) = UCase(mo("Path")) Then
 
@@ -477,6 +472,16 @@ Public Module Utilities
   Dim MascotDaemonLock As System.IO.StreamWriter
   Dim MascotDaemonEngineLock As System.IO.StreamWriter
 
+  ' Fills Items with this machine's disk shares, found through WMI
+  Friend Sub LoadLocalShares()
+    Dim MyScope As System.Management.ManagementScope = New System.Management.ManagementScope(DirSepChar + DirSepChar + "." + DirSepChar + "root" + DirSepChar + "cimv2")
+    Dim MySearcher As System.Management.ManagementObjectSearcher = _
+            New System.Management.ManagementObjectSearcher("select Name, Path, Type from win32_share WHERE Type='0'")
+    MySearcher.Scope = MyScope
+    MyScope.Connect()
+    Items = MySearcher.Get()
+  End Sub
+
   Public Function GetLocalName(ByVal FolderPath As String) As String
     Dim MyLocalName As String
     If Left(FolderPath, 2) <> DirSepChar + DirSepChar Then
@@ -487,13 +492,8 @@ Public Module Utilities
       Return FolderPath
     End If
     If Items Is Nothing Then
-      Dim MyScope As System.Management.ManagementScope = New System.Management.ManagementScope(DirSepChar + DirSepChar + "." + DirSepChar + "root" + DirSepChar + "cimv2")
-      Dim MySearcher As System.Management.ManagementObjectSearcher = _
-              New System.Management.ManagementObjectSearcher("select Name, Path, Type from win32_share WHERE Type='0'")
       Try
-        MySearcher.Scope = MyScope
-        MyScope.Connect()
-        Items = MySearcher.Get()
+        LoadLocalShares()
       Catch ex As Exception
         Return FolderPath
       End Try
