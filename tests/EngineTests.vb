@@ -106,7 +106,8 @@ Public Class EngineTests
     Private Shared Function AddTask(conn As String, task As DaemonTaskRow, ParamArray files() As String) As Integer
         Dim parFile As String = Path.Combine(Dir, "search.par")
         Dim search As String = If(files.Any(Function(f) f.EndsWith(".txt")), "PMF" & vbCrLf & "TOL=0.5" & vbCrLf & "TOLU=Da" & vbCrLf & "MASS=Monoisotopic", "MIS")
-        File.WriteAllText(parFile, "SEARCH=" & search & vbCrLf & "DB=SwissProt" & vbCrLf & "CLE=Trypsin" & vbCrLf & "FORMAT=Mascot generic" & vbCrLf)
+        ' with a blank line, as a parameter file edited by hand may hold
+        File.WriteAllText(parFile, "SEARCH=" & search & vbCrLf & vbCrLf & "DB=SwissProt" & vbCrLf & "CLE=Trypsin" & vbCrLf & "FORMAT=Mascot generic" & vbCrLf)
         Using db As New MascotDBConnection(conn, 5)
             With task
                 .task_status = "new" : .start_time = Now : .computer_name = Environment.MachineName

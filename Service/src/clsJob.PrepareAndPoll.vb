@@ -13,8 +13,8 @@ Partial Class clsJob
 #Region "Housekeeping"
     ''' <summary>
     ''' This prepares a job for submission and returns True when it is ready. On a missing parameter
-    ''' set, or a merge requested for a non-MS/MS search, it logs a warning, pauses the task and
-    ''' returns False.
+    ''' set, a search form that could not be built, or a merge requested for a non-MS/MS search, it
+    ''' logs a warning, pauses the task and returns False.
     ''' </summary>
     Protected Function Housekeeping()
         Try
@@ -53,7 +53,10 @@ Partial Class clsJob
 
         If boolFound Then
             'go make the form that's going to be posted for a new search ..
-            MakeUpload()
+            If Not MakeUpload() Then
+                PauseTask()
+                Return False
+            End If
         Else
             g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", _
                 "(MDS1146) Parameter set (" & parameter_set & ") not found", False)
@@ -117,7 +120,7 @@ Partial Class clsJob
     ''' This builds the multipart body of a search form into strMimeProto. FORMVER comes first, then
     ''' optional fields that depend on the server version, then one part per parameter.
     ''' </summary>
-    Protected Sub MakeUpload()
+    Protected Function MakeUpload() As Boolean
 
         Dim strNewline As String
         Dim strFormField() As String
@@ -201,7 +204,8 @@ Partial Class clsJob
                     Do While Not objReader.EndOfStream
                         strNewline = objReader.ReadLine
                         ' The limit of 2 splits at the first "=" only, so "COM=a=b" gives "COM"
-                        ' and "a=b" and the value keeps its own equals signs.
+                        ' and "a=b" and the value keeps its own equals signs. A line without
+                        ' "=", such as a blank one, adds no field.
                         strNextTag = strNewline.Split("=".ToCharArray(), 2)
                         If IsArray(strNextTag) Then
                             If strNextTag.Length = 2 And strNextTag(0) = "QUANTITATION" Then
@@ -232,7 +236,7 @@ Partial Class clsJob
                                         sbMime.Append(MIME_NEWLINE)
                                     End If
                                 Next
-                            Else
+                            ElseIf strNextTag.Length = 2 Then
                                 If strNextTag.Length = 2 And (strNextTag(0) = "USERNAME" Or strNextTag(0) = "USEREMAIL") Then
                                     For Each strValues In tag_list
                                         ' Each tag_list entry is a pair of the form "old" &
@@ -336,13 +340,15 @@ Partial Class clsJob
             End If
 
             ' The prototype ends after the last field, with no closing boundary line. If an error
-            ' occurs, it is logged and strMimeProto keeps its earlier value.
+            ' occurs, it is logged, strMimeProto keeps its earlier value and False is returned.
             strMimeProto = sbMime.ToString
+            Return True
         Catch e As Exception
             Dim Msg As String = "(MDS1015) " & e.Message
             g_Log.AddEvent(MascotLog.eEventLevel.eWarning, uID, task_label, " ", Msg, False)
+            Return False
         End Try
-    End Sub
+    End Function
 #End Region
 
 #Region "Running a search"
@@ -447,8 +453,8 @@ Partial Class clsJob
                     temp_search_priority = -1
                 End If
             Case "complete"
-                ' The results cache is checked before follow-up. Each branch that only waits exits
-                ' early so the next poll can look again.
+                ' The results cache is checked before follow-up. Each branch that abandons the
+                ' search exits early, as does each that only waits, so the next poll can look again.
                 If GetHttpDocWithLogin(task_mascot_url, "client.pl?results_cache_status&task_id=" & t_CurrentFile.mascot_task_id, taskpar) Then
                     If InStr(taskpar, "missing_resultsfile") Or _
                         InStr(taskpar, "missing_results_filename") Then
@@ -457,12 +463,14 @@ Partial Class clsJob
                             UpdateDistillerSearchStatus(StatusInfo)
                         End If
                         AbandonSearch()
+                        Exit Sub
                     ElseIf InStr(taskpar, "unknown_id") Then 'this means that we didn't get given a task ID correctly
                         If File.Exists(rover_path) And import_filter = "Mascot Distiller" Then
                             StatusInfo.StatusMsg = "Invalid task ID"
                             UpdateDistillerSearchStatus(StatusInfo)
                         End If
                         AbandonSearch()
+                        Exit Sub
                     ElseIf InStr(taskpar, "creating=") Then
                         'it's in hand now
                         Exit Sub
