@@ -262,7 +262,15 @@ Partial Friend Class clsJob
             ' Do it
             my_job_import_generic = False
             upload_path = ""
-            ' A non-zero exit code skips all output handling and goes straight to the retry path.
+            ' The captured output is closed whatever the exit code.
+            If SaveStdOut Then
+                ' Let the redirected output drain before closing the writer
+                m_GenericProc.WaitForExit()
+                m_StdOut.Flush()
+                m_StdOut.Close()
+                m_StdOut = Nothing
+            End If
+            ' A non-zero exit code skips all peak list handling and goes straight to the retry path.
             If m_GenericProc.ExitCode = 0 Then
                 If SpecialProcessing = "MergeDTA" Then
                     'Write DTAs to upload file
@@ -333,13 +341,6 @@ Partial Friend Class clsJob
                             End If
                         End If
                     End If
-                End If
-                If SaveStdOut Then
-                    ' Let the redirected output drain before closing the writer
-                    m_GenericProc.WaitForExit()
-                    m_StdOut.Flush()
-                    m_StdOut.Close()
-                    m_StdOut = Nothing
                 End If
 
                 If IO.File.Exists(MungFilePath(my_data_path, import_filter_output_extension)) Then
