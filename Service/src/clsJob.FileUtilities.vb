@@ -383,9 +383,10 @@ CleanUp:
                 End If
             Next
         Catch e As Exception
+            ' A file that cannot be opened, such as one locked by another process, is not ready.
             Dim Message As String = "(MDS1066) " & e.Message
             g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, filename, Message, t_CurrentResult)
-            Return iTotalFiles
+            Return -iTotalFiles
         End Try
         ' For example, 5000 bytes with a failed open gives -5000.
         iTotalFiles = iTotalFiles * iFilesStatus
@@ -493,7 +494,8 @@ CloseFile:
 
     ''' <summary>
     ''' Concatenates every task file's peak list into one MGF in the cache and adds a row for it.
-    ''' Returns False on an unmergeable format, shutdown, pause or a failed insert.
+    ''' Returns False on an unmergeable format, a read or write error, shutdown, pause or a failed
+    ''' insert.
     ''' </summary>
     Protected Function MergeDataFiles() As Boolean
         Dim blnMergedOK As Boolean = False
@@ -505,8 +507,8 @@ CloseFile:
 
         Console.WriteLine(Now() & " " & uID & " Enter MergeDataFiles")
 
-        ' From here, a failing statement is skipped and processing continues.
-        On Error Resume Next
+        ' From here, a failing statement, such as a read or write error, ends the merge unfinished.
+        On Error GoTo HandleError
         ' Merge them all together
         Dim chunkFile = Path.Combine(my_peak_list_cache, "mascot_daemon_merge.mgf")
 
@@ -613,6 +615,10 @@ CloseFile:
             End If
         End Using
         blnMergedOK = True
+        Return blnMergedOK
+
+HandleError:
+        g_Log.AddEvent(MascotLog.eEventLevel.eError, uID, task_label, "", "(MDS1194) " & Err.Number & ": " & Err.Description, False)
         Return blnMergedOK
     End Function
 
