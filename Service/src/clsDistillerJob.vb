@@ -835,7 +835,8 @@ InitialiseDistiller_error:
             lErrNumber = Err.Number
 
             g_Log.AddEvent(eError, uID, task_label, my_data_file, sErrMsg, t_CurrentResult)
-            objPklCol.CancelProcessing()
+            ' The completion branch may already have released the peak lists.
+            If Not IsNothing(objPklCol) Then objPklCol.CancelProcessing()
             DestroyDistillerObjects()
             my_job_processing = False
 
