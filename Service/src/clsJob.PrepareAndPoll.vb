@@ -237,7 +237,7 @@ Partial Class clsJob
                                     End If
                                 Next
                             ElseIf strNextTag.Length = 2 Then
-                                If strNextTag.Length = 2 And (strNextTag(0) = "USERNAME" Or strNextTag(0) = "USEREMAIL") Then
+                                If strNextTag(0) = "USERNAME" Or strNextTag(0) = "USEREMAIL" Then
                                     For Each strValues In tag_list
                                         ' Each tag_list entry is a pair of the form "old" &
                                         ' vbNullChar & "new". A value equal to the first half is
